@@ -1,0 +1,57 @@
+Partial Class frmMain
+    Inherits System.Windows.Forms.Form
+
+    Friend WithEvents dlbDevices As DalreLia.DeviceListBox
+    Friend WithEvents scOuterContainer As System.Windows.Forms.SplitContainer
+    Friend WithEvents ssStatusStrip As System.Windows.Forms.StatusStrip
+    Friend WithEvents tsslStatus As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents tspbProgress As System.Windows.Forms.ToolStripProgressBar
+    Friend WithEvents tlpDeviceInterface As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents lblDeviceVersion As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceNameLabel As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceVersionLabel As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceName As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceIPAddressLabel As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceIPAddress As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceIDLabel As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceID As System.Windows.Forms.Label
+    Friend WithEvents cmsDeviceContext As System.Windows.Forms.ContextMenuStrip
+    Friend WithEvents mnuDeviceContextImport As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceContextDelete As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents tsslLastImport As System.Windows.Forms.ToolStripStatusLabel
+    Friend WithEvents msMenu As System.Windows.Forms.MenuStrip
+    Friend WithEvents mnuFile As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuFileClose As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSettings As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuSettingsConfiguration As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDevice As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceImport As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceDelete As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceUpdate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceEditConfig As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceContextUpdate As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceContextEditConfig As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents mnuDeviceContextExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents lblDeviceStockDateLabel As System.Windows.Forms.Label
+    Friend WithEvents lblDeviceStockDate As System.Windows.Forms.Label
+    Friend WithEvents ugProducts As Infragistics.Win.UltraWinGrid.UltraGrid
+    Friend WithEvents TableLayoutPanel1 As System.Windows.Forms.TableLayoutPanel
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents butFilterApply As System.Windows.Forms.Button
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents txtFilterBarcode As System.Windows.Forms.TextBox
+    Friend WithEvents txtFilterProductCode As System.Windows.Forms.TextBox
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents txtFilterDescription As System.Windows.Forms.TextBox
+    Friend WithEvents mnuFileExit As System.Windows.Forms.ToolStripMenuItem
+    Friend WithEvents ToolStripSeparator1 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents ToolStripSeparator2 As System.Windows.Forms.ToolStripSeparator
+    Friend WithEvents mnuView As ToolStripMenuItem
+    Friend WithEvents mnuViewStockManagement As ToolStripMenuItem
+    Friend WithEvents mnuViewStocktake As ToolStripMenuItem
+    Friend WithEvents pnlStockManagement As Panel
+    Friend WithEvents pnlStocktake As Panel
+    Private WithEvents ugScans As Infragistics.Win.UltraWinGrid.UltraGrid
+    Friend WithEvents TableLayoutPanel2 As TableLayoutPanel
+End Class
