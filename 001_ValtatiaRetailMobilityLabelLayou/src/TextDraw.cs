@@ -147,13 +147,12 @@ namespace Valtatia.RetailMobility.LabelLayout
 				blnEmpty = true;
 				foreach (String strWord in strLine.Split(new char[] { ' ' }, StringSplitOptions.None))
 				{
-					blnEmpty = false;
-
 					// Repeated spaces produce empty words, which are skipped so they add no width.
 					if (String.IsNullOrWhiteSpace(strWord))
 					{
 						continue;
 					}
+					blnEmpty = false;
 
 					sngWidth = TextDraw.MeasureString(strWord, fFont).Width;
 					// Only the word's own width is tested here, not the joining space, so a line

@@ -219,6 +219,23 @@ Public Class BarcodeCODE128
         Return bmTarget
     End Function
     ''' <summary>
+    ''' Each module becomes intScale columns of intHeight pixels, so the bars stand upright and the
+    ''' code reads left to right, with intQuietZone modules of background on either side.
+    ''' </summary>
+    Public Shared Function CompileBarcodeBitmapHorizontalFixedScale(strData As String, intHeight As Integer, intScale As Integer, scWhite As SKColor, scBlack As SKColor, intQuietZone As Integer) As SKBitmap
+        Dim abytSourceBars() As Byte = CompileBarcode(strData)
+        Dim bmTarget As New SKBitmap((abytSourceBars.Length + 2 * intQuietZone) * intScale, intHeight, SKColorType.Rgb888x, SKAlphaType.Opaque)
+        Using cvTarget As New SKCanvas(bmTarget), pBar As New SKPaint With {.Color = scBlack}
+            cvTarget.Clear(scWhite)
+            For intOuter = 0 To abytSourceBars.Length - 1
+                If abytSourceBars(intOuter) <> 0 Then
+                    cvTarget.DrawRect((intQuietZone + intOuter) * intScale, 0, intScale, intHeight, pBar)
+                End If
+            Next
+        End Using
+        Return bmTarget
+    End Function
+    ''' <summary>
     ''' Returns one byte per module, with 255 for a bar and 0 for a space. For example, widths 2, 1,
     ''' 2 become 255, 255, 0, 255, 255.
     ''' </summary>
