@@ -1,4 +1,4 @@
-Imports Sync
+Imports DalreLia.Sync
 
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
@@ -101,6 +101,42 @@ Partial Public Class frmMain
                 End Sub)
         End If
     End Sub
+
+    Private Function UpdateStocktake(ByVal dDevice As Device, ByVal sStocktake As Database.StStocktake, ByVal blnFinal As Boolean, ByVal blnStocktake As Boolean) As Boolean
+        Return ProcessSync(dDevice, blnStocktake, False, blnFinal)
+    End Function
+
+    Private Function UpdateProducts(ByVal dDevice As Device) As Boolean
+        Return ProcessSync(dDevice, False, True, False)
+    End Function
+
+    ''' <summary>
+    ''' One Sync pass with the device, as modMain.StartSyncingToDevices runs it; a failure is raised
+    ''' to SyncDevice's error callback.
+    ''' </summary>
+    Private Function ProcessSync(ByVal dDevice As Device, ByVal blnStocktake As Boolean, ByVal blnProducts As Boolean, ByVal blnFinal As Boolean) As Boolean
+        Using oClient As New SyncClient(dDevice.SyncEndpoint, dDevice.DeviceType)
+            oClient.UseDataCompression = Settings.SyncUseCompression
+
+            Dim oSyncManager As New Sync(oClient)
+
+            AddHandler oSyncManager.StatusUpdated, AddressOf StocktakeSync_StatusUpdated
+
+            Try
+                oSyncManager.UseDatabaseDownload = (dDevice.DeviceType = DeviceType.StocktakeScanner OrElse dDevice.DeviceType = DeviceType.StocktakeScannerV2 OrElse dDevice.DeviceType = DeviceType.CombinedStocktakeShelfLabel)
+                oSyncManager.SyncStocktake = blnStocktake
+                oSyncManager.SyncProducts = blnProducts
+                oSyncManager.StocktakeFinalSync = blnFinal
+                oSyncManager.DeviceType = dDevice.DeviceType
+
+                oSyncManager.Process()
+            Finally
+                RemoveHandler oSyncManager.StatusUpdated, AddressOf StocktakeSync_StatusUpdated
+            End Try
+        End Using
+
+        Return True
+    End Function
 
     Private Sub StocktakeSync_StatusUpdated(ByVal sender As Object, ByVal e As StatusUpdatedEventArgs)
         Dim intProgress As Single

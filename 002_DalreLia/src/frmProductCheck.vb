@@ -1,5 +1,6 @@
 Imports System.IO
 Imports DalreLia.Database
+Imports DalreLia.Database.Database
 
 ''' <summary>
 ''' Counts products without barcodes, barcodes without products and duplicate product names, and can
