@@ -27,7 +27,11 @@ Public Class AppCommunication : Implements IDisposable
 
     Public Sub New()
         m_ewhsSecurity = New System.Security.AccessControl.EventWaitHandleSecurity
-        m_ewhsSecurity.AddAccessRule(New System.Security.AccessControl.EventWaitHandleAccessRule(System.Environment.UserDomainName & "\" & System.Environment.UserName, System.Security.AccessControl.EventWaitHandleRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+        Try
+            m_ewhsSecurity.AddAccessRule(New System.Security.AccessControl.EventWaitHandleAccessRule(System.Environment.UserDomainName & "\" & System.Environment.UserName, System.Security.AccessControl.EventWaitHandleRights.FullControl, System.Security.AccessControl.AccessControlType.Allow))
+        Catch ex As System.Security.Principal.IdentityNotMappedException
+            ' Mono can't map the account name; the handle keeps its default access.
+        End Try
 
         Dim blnCreated As Boolean
         ' blnCreated is False when another process already owns this name, which is how a second

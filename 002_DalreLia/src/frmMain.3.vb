@@ -16,8 +16,8 @@ Partial Public Class frmMain
 
         Dim strArgument As String
 
-        Dim dtQueryResults = (From si In Database.StStockItems
-                              Join sl In Database.StStockLevels
+        Dim dtQueryResults = (From si In Database.Database.StStockItems
+                              Join sl In Database.Database.StStockLevels
                               On si.ItemID Equals sl.ItemID
                               Where si.StocktakeID = m_sStocktake.StocktakeID
                               Order By si.ItemID, sl.Location
@@ -68,8 +68,8 @@ Partial Public Class frmMain
         ' ItemCount 1 and value 20.00.
         Dim dtQueryResultsLocation = From tbl In
                                          (
-                                         From sl In Database.StStockLevels
-                                         Join si In Database.StStockItems
+                                         From sl In Database.Database.StStockLevels
+                                         Join si In Database.Database.StStockItems
                                          On sl.ItemID Equals si.ItemID
                                          Where si.StocktakeID = m_sStocktake.StocktakeID
                                          Group By sl.Location, sl.ItemID
@@ -116,7 +116,7 @@ Partial Public Class frmMain
         ' Counts are summed per item and location, then per item, so Count is the item's total
         ' over all locations. This query has no stocktake filter; items are limited to the current
         ' stocktake when it is joined below.
-        Dim dtLevels = From sl In Database.StStockLevels
+        Dim dtLevels = From sl In Database.Database.StStockLevels
                        Group By sl.ItemID, sl.Location
                        Into Count = Sum(sl.Count)
                        Group By ItemID
@@ -130,7 +130,7 @@ Partial Public Class frmMain
         ' through.
         Dim dtResults = (From si In
                              (
-                             From si In Database.StStockItems
+                             From si In Database.Database.StStockItems
                              Where si.StocktakeID = m_sStocktake.StocktakeID
                              Select si
                              )

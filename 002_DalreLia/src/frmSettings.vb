@@ -99,6 +99,8 @@ Public Class frmSettings
     objConnectionString.IntegratedSecurity = (cmbAuthentication.SelectedIndex = 0)
     objConnectionString.ConnectTimeout = 15
     Settings.ConnectionString = objConnectionString.ConnectionString
+    Settings.SyncBatchSize = nudUploadBatchSize.Value
+    Settings.SyncUseCompression = cbUploadUseCompression.Checked
 
     ' The two stores are saved one after the other; if the second throws, the first is already
     ' written.

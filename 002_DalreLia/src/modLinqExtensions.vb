@@ -4,7 +4,7 @@ Module modLinqExtensions
     ''' Items are late-bound and must expose Location and Count; counts are summed per location,
     ''' e.g. (1,5),(2,3),(1,2) gives "L1: 7, L2: 3".
     ''' </summary>
-    Public Function LocationCounts(islStockLevels As IEnumerable(Of Object)) As String
+    <Runtime.CompilerServices.Extension> Public Function LocationCounts(islStockLevels As IEnumerable(Of Object)) As String
         Dim dctLocations As New Dictionary(Of String, Integer)
         For Each objLocation As Object In islStockLevels
             If dctLocations.ContainsKey(objLocation.Location) Then
