@@ -35,7 +35,7 @@ CREATE TABLE [smBarcodes] (
 CREATE TABLE [stStocktakes] (
     [StocktakeID] uniqueidentifier NOT NULL PRIMARY KEY,
     [StoreCode] nvarchar(20) NOT NULL,
-    [StocktakeCode] nvarchar(20) NOT NULL,
+    [StocktakeCode] nvarchar(50) NOT NULL,
     [ImportTimestamp] datetime NOT NULL,
     [FreezeDate] datetime NOT NULL,
     [ExportTimestamp] datetime NULL,
