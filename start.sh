@@ -5,7 +5,7 @@
 # Data: $DALRELIA_DATA (default ~/.dalrelia): db/ for the databases, devices/ for the devices.
 set -u
 cd "$(dirname "$0")"
-export MONO_IOMAP=all
+export MONO_IOMAP=all LANG=${LANG:-en_GB.UTF-8}
 data=${DALRELIA_DATA:-$HOME/.dalrelia}
 mkdir -p "$data/db" "$data/devices"
 dotnet build DalreLia.slnx -nologo -v q -clp:ErrorsOnly || exit 1

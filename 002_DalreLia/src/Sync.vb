@@ -211,9 +211,9 @@ Public Class Sync
 						' Stocktake will be started by the back once the device starts counting
 						m_ssdoOperations.SetStocktakeID(Guid.Empty)
 					Case frmSyncMismatch.ResolutionMethod.Proceed
-						' User decided to proceed anyway: mark the local stocktake completed,
+						' User decided to proceed anyway: mark the device's stocktake uncompleted,
 						' download the stock levels and clear the stock data on the device.
-						SetStocktakeCompleted(gLocalID, True)
+						SetStocktakeCompleted(gRemoteID, False)
 
 						' We're unlikely to get an old stocktakeID to download previous stocktake levels and we're definately not going to duplicated scans.
 						DownloadStockLevels()
@@ -257,9 +257,9 @@ Public Class Sync
 
 						m_ssdoOperations.SetStocktakeID(gLocalID)
 					Case frmSyncMismatch.ResolutionMethod.Proceed
-						' User decided to proceed anyway: mark the local stocktake completed,
+						' User decided to proceed anyway: mark the device's stocktake uncompleted,
 						' download the stock levels and send the local scans.
-						SetStocktakeCompleted(gLocalID, True)
+						SetStocktakeCompleted(gRemoteID, False)
 
 						' We're unlikely to get an old stocktakeID to download previous stocktake levels and we're definately not going to duplicated scans.
 						DownloadStockLevels()

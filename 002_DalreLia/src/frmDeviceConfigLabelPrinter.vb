@@ -62,15 +62,20 @@ Public Class frmDeviceConfigLabelPrinter
     End Sub
 
     Private Sub UpdatePreview()
-        Using skImage As SKImage = SKImage.FromBitmap(m_lLabel.GetLabelBitmap()), skData As SKData = skImage.Encode(SKEncodedImageFormat.Png, 100)
-            If picPreview.Image IsNot Nothing Then picPreview.Image.Dispose()
-            picPreview.Image = New Bitmap(New MemoryStream(skData.ToArray()))
-        End Using
+        If picPreview.Image IsNot Nothing Then picPreview.Image.Dispose()
+        picPreview.Image = Nothing
+        Try
+            Using skImage As SKImage = SKImage.FromBitmap(m_lLabel.GetLabelBitmap()), skData As SKData = skImage.Encode(SKEncodedImageFormat.Png, 100)
+                picPreview.Image = New Bitmap(New MemoryStream(skData.ToArray()))
+            End Using
+        Catch ex As ArgumentException
+            ' Settings that can't be drawn yet (no size, no barcode height) leave the preview empty.
+        End Try
     End Sub
 
     Private Sub dgvSettings_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs) Handles dgvSettings.CellValidating
         ' A value the setting can't take keeps the cell in edit until it is corrected.
-        If e.ColumnIndex <> 1 OrElse Not dgvSettings.IsCurrentCellDirty Then Return
+        If e.ColumnIndex <> 1 OrElse e.RowIndex < 0 Then Return
         Try
             SetLabelValue(CStr(dgvSettings.Rows(e.RowIndex).Cells(0).Value), CStr(e.FormattedValue))
         Catch ex As Exception
