@@ -68,23 +68,22 @@ Public Class frmDeviceConfigLabelPrinter
             Using skImage As SKImage = SKImage.FromBitmap(m_lLabel.GetLabelBitmap()), skData As SKData = skImage.Encode(SKEncodedImageFormat.Png, 100)
                 picPreview.Image = New Bitmap(New MemoryStream(skData.ToArray()))
             End Using
-        Catch ex As ArgumentException
+        Catch ex As Exception
             ' Settings that can't be drawn yet (no size, no barcode height) leave the preview empty.
         End Try
     End Sub
 
-    Private Sub dgvSettings_CellValidating(sender As Object, e As DataGridViewCellValidatingEventArgs) Handles dgvSettings.CellValidating
-        ' A value the setting can't take keeps the cell in edit until it is corrected.
-        If e.ColumnIndex <> 1 OrElse e.RowIndex < 0 Then Return
-        Try
-            SetLabelValue(CStr(dgvSettings.Rows(e.RowIndex).Cells(0).Value), CStr(e.FormattedValue))
-        Catch ex As Exception
-            e.Cancel = True
-        End Try
-    End Sub
-
     Private Sub dgvSettings_CellValueChanged(sender As Object, e As DataGridViewCellEventArgs) Handles dgvSettings.CellValueChanged
-        If e.RowIndex >= 0 AndAlso e.ColumnIndex = 1 Then UpdatePreview()
+        If e.RowIndex < 0 OrElse e.ColumnIndex <> 1 Then Return
+        Dim strName As String = CStr(dgvSettings.Rows(e.RowIndex).Cells(0).Value)
+        Try
+            SetLabelValue(strName, CStr(dgvSettings.Rows(e.RowIndex).Cells(1).Value))
+        Catch ex As Exception
+            ' A value the setting can't take is put back.
+            dgvSettings.Rows(e.RowIndex).Cells(1).Value = GetLabelValue(strName)
+            Return
+        End Try
+        UpdatePreview()
     End Sub
 
     Private Sub butCalculator_Click(sender As Object, e As EventArgs) Handles butCalculator.Click
@@ -94,10 +93,7 @@ Public Class frmDeviceConfigLabelPrinter
         Using fCalculator As New frmDotCalculator
             fCalculator.DotsPerInch = 200
             fCalculator.Dots = CInt(dgvrRow.Cells(1).Value)
-            If fCalculator.ShowDialog(Me) = DialogResult.OK Then
-                SetLabelValue(CStr(dgvrRow.Cells(0).Value), fCalculator.Dots.ToString(CultureInfo.InvariantCulture))
-                dgvrRow.Cells(1).Value = GetLabelValue(CStr(dgvrRow.Cells(0).Value))
-            End If
+            If fCalculator.ShowDialog(Me) = DialogResult.OK Then dgvrRow.Cells(1).Value = fCalculator.Dots.ToString(CultureInfo.InvariantCulture)
         End Using
     End Sub
 
