@@ -39,8 +39,12 @@ PriceCheckKiosk 11111111-1111-1111-1111-000000000004 Kiosk1 7004
 CombinedStocktakeShelfLabel 11111111-1111-1111-1111-000000000005 Combined1 7005
 DEVICES
 exe=002_DalreLia/src/bin/Debug/net48/DalreLia.exe
-if [ -n "${DISPLAY:-}" ]; then
-  ip netns exec dl_app env DISPLAY="$DISPLAY" MONO_IOMAP=all mono "$exe"
-else
-  ip netns exec dl_app xvfb-run -a env MONO_IOMAP=all mono "$exe"
+if [ -z "${DISPLAY:-}" ]; then
+  # No display: a virtual one, with trayer as its system tray so the tray icon can be used
+  n=50; while [ -e /tmp/.X11-unix/X$n ]; do n=$((n + 1)); done
+  Xvfb :$n -screen 0 1280x900x24 -nolisten tcp >/dev/null 2>&1 &
+  pids+=($!); export DISPLAY=:$n; sleep 1
+  echo "display $DISPLAY"
 fi
+command -v trayer >/dev/null && { trayer --edge top --align right --widthtype pixel --width 200 --height 32 >/dev/null 2>&1 & pids+=($!); }
+ip netns exec dl_app env DISPLAY="$DISPLAY" MONO_IOMAP=all LANG="$LANG" mono "$exe"
