@@ -5,7 +5,9 @@
 # Data: $DALRELIA_DATA (default ~/.dalrelia): db/ for the databases, devices/ for the devices.
 set -u
 cd "$(dirname "$0")"
-export MONO_IOMAP=all LANG=${LANG:-en_GB.UTF-8}
+export MONO_IOMAP=all
+# Mono takes number and date formats from LANG; C or POSIX would show prices with the generic sign
+case "${LANG:-C}" in C|C.*|POSIX) export LANG=en_AU.UTF-8 ;; esac
 data=${DALRELIA_DATA:-$HOME/.dalrelia}
 mkdir -p "$data/db" "$data/devices"
 dotnet build DalreLia.slnx -nologo -v q -clp:ErrorsOnly || exit 1
