@@ -17,8 +17,14 @@ dotnet stubs/SqlServer/bin/Debug/net10.0/SqlServer.dll 14330 "$db" >"$log/sql.tx
 sqlpid=$!
 sleep 2
 runner=$(ls ~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48*/xunit.console.exe | head -1)
+# The tests write settings.xml: as root they get a private folder over the program's settings folder
+isolate() {
+  if mkdir -p /usr/share/Valtatia 2>/dev/null && unshare -m true 2>/dev/null; then
+    unshare -m sh -c 'mount --bind "$0" /usr/share/Valtatia && exec "$@"' "$(mktemp -d)" "$@"
+  else "$@"; fi
+}
 DALRELIA_TEST_SQL="Data Source=127.0.0.1,14330;Initial Catalog=DalreLiaTest;User ID=sa;Password=test" \
-  xvfb-run -a mono "$runner" 002_DalreLia/tests/bin/Debug/net48/DalreLia.Tests.dll -noshadow | tee "$log/002.txt"
+  isolate xvfb-run -a mono "$runner" 002_DalreLia/tests/bin/Debug/net48/DalreLia.Tests.dll -noshadow | tee "$log/002.txt"
 kill $sqlpid 2>/dev/null
 t=$(grep -oE 'Total: [0-9]+, Errors: [0-9]+, Failed: [0-9]+' "$log/002.txt" | tail -1)
 if [ -z "$t" ]; then failed=$((failed + 1)); else

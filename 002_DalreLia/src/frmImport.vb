@@ -375,7 +375,7 @@ Public Class frmImport
 
                                 'Delete items which are not represented in the import file.
                                 exItems.AddRange(From row As DataRow In dtStockItems.Rows Select CType(row("Item Code"), String))
-                                For Each stItem In rblStockItems
+                                For Each stItem In rblStockItems.ToList()
                                     If Not exItems.Contains(stItem.Code) Then rblStockItems.Remove(stItem)
                                 Next
 

@@ -198,7 +198,7 @@ Partial Public Class frmMain
                                          "Office",
                                          CInt(e.Cell.Row.Cells.Item("ItemID").Value),
                                          CStr(e.Cell.Row.Cells.Item("Location").Value),
-                                         Date.Now,
+                                         Date.UtcNow,
                                          DifferenceCount,
                                          True)
 
