@@ -243,20 +243,6 @@ Namespace Database
 #End Region
 #Region " Save "
 
-      Public Overloads Shared Sub Save(rblRecords As RecordBindingList(Of StStocktake))
-
-         Using scConnection As New SqlConnection(Settings.ConnectionString)
-
-            scConnection.Open()
-
-            Save(rblRecords, scConnection)
-
-            scConnection.Close()
-
-         End Using
-
-      End Sub
-
       ''' <summary>
       ''' Deletes removed records, then inserts new and updates dirty ones, all in one transaction
       ''' on an open connection; if any statement throws, nothing is committed.
