@@ -107,6 +107,8 @@ Partial Public Class frmMain
     End Function
 
     Private Function UpdateProducts(ByVal dDevice As Device) As Boolean
+        ' Stocktake scanners hold no product tables: only product devices take products.
+        If dDevice.DeviceType = DeviceType.StocktakeScanner OrElse dDevice.DeviceType = DeviceType.StocktakeScannerV2 Then Return True
         Return ProcessSync(dDevice, False, True, False)
     End Function
 

@@ -41,11 +41,4 @@ Public Class AdminAndStocktakeTests
         Assert.False(blnShownWithoutHash)
     End Sub
 
-    <Fact>
-    Public Sub StocktakeIsCurrentOnlyWhenActiveAndNotCompleted()
-        Dim ablnCurrent = From blnActive In {False, True} From blnCompleted In {False, True}
-                          Select (New Database.StStocktake With {.Active = blnActive, .Completed = blnCompleted}).Current
-        Assert.Equal({False, False, True, False}, ablnCurrent.ToArray())
-    End Sub
-
 End Class

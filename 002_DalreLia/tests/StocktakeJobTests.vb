@@ -178,6 +178,21 @@ Public Class StocktakeJobTests
         dgvGrid.CurrentCell = dgvGrid.Rows.Cast(Of DataGridViewRow)().First(Function(r) Equals(CType(r.DataBoundItem, DataRowView)(strColumn), objValue)).Cells(0)
     End Sub
 
+    ''' <summary>Selects the device in the device list and runs mnuSync of the Device menu on it, as a user does; waits until the sync ends.</summary>
+    Private Shared Sub SyncFromMenu(frm As frmMain, dev As DeviceHost, mnuSync As ToolStripMenuItem)
+        modMain.BackgroundTasks.SetDataAvailable(True)
+        modMain.TaskScheduler = New Scheduler()
+        If frm.dlbDevices.Items.Count = 0 Then frm.dlbDevices.Items.Add(New DalreLia.Device With {.DeviceID = dev.DeviceID, .DeviceType = dev.Type, .SyncEndpoint = dev.Endpoint, .MachineName = dev.Name, .Present = True, .Available = True, .Configured = True})
+        frm.dlbDevices.SelectedIndex = 0
+        Assert.True(mnuSync.Enabled, mnuSync.Text)
+        mnuSync.PerformClick()
+        Do Until frm.dlbDevices.Enabled
+            Application.DoEvents()
+        Loop
+        modMain.TaskScheduler.Enabled = False
+        modMain.TaskScheduler = Nothing
+    End Sub
+
 #End Region
 
 #Region "Jobs"
@@ -406,6 +421,60 @@ Public Class StocktakeJobTests
         Dim slAdded = Database.Database.StStockLevels.Single(Function(l) l.ItemID = intItemID AndAlso l.Location = "9")
         Assert.Equal(New Object() {"Office", 4, True}, New Object() {slAdded.User, slAdded.Count, slAdded.IsAdjustment})
         Assert.InRange(slAdded.Timestamp, Date.UtcNow.AddMinutes(-1), Date.UtcNow)
+    End Sub
+
+    <Theory>
+    <InlineData(DeviceType.StocktakeScanner)>
+    <InlineData(DeviceType.CombinedStocktakeShelfLabel)>
+    Public Sub FinalSyncTakesTheScansInAndClearsTheDeviceAndSendsProductsToAProductDevice(dtType As DeviceType)
+        Dim stStocktake = Seed("FIN", True, False, "800|Flour")
+        Database.Database.SmProducts.Add(New SmProduct(m_strStore, "Flour 1kg", 2.2D, 2.2D, "A", "P", New Date(2030, 1, 31), ""))
+        Using dev As New DeviceHost(dtType)
+            RunMain(Sub(frm)
+                        SyncFromMenu(frm, dev, frm.mnuDeviceUpdateStocktake)
+                        dev.Scan("800,3,7")
+                        SyncFromMenu(frm, dev, frm.mnuDeviceUpdateStocktakeFinal)
+                    End Sub)
+            Using scClient As New SyncClient(dev.Endpoint, dev.Type)
+                Assert.Equal(Guid.Empty, scClient.GetStocktakeID())
+            End Using
+            If dtType = DeviceType.CombinedStocktakeShelfLabel Then
+                Using scDevice As New SQLite.SQLiteConnection(Path.Combine(dev.Folder, "device.db"))
+                    Assert.Equal("Flour 1kg", scDevice.ExecuteScalar(Of String)("SELECT [Description] FROM [DBProduct] WHERE [ProductCode] = '" & m_strStore & "'"))
+                End Using
+            End If
+        End Using
+        Database.Database.Initialize(ms_strConnection)
+        Dim slLevel = Database.Database.StStockLevels.Single(Function(l) l.ItemID = Item(stStocktake, "800").ItemID)
+        Assert.Equal(("3", 7), (slLevel.Location, slLevel.Count))
+    End Sub
+
+    <Fact>
+    Public Sub FinalSyncOfACompletedStocktakeAsksAndUncompletesItToTakeTheScansIn()
+        Dim stStocktake = Seed("FCM", True, False, "810|Sugar")
+        Dim mtShown As frmSyncMismatch.MismatchType
+        AnswerMessage(DialogResult.Yes)
+        AnswerMessage(DialogResult.OK)
+        Answer(Of frmSyncMismatch)(Sub(f)
+                                       mtShown = f.Mismatch
+                                       f.rbUncomplete.Checked = True
+                                       f.butAccept.PerformClick()
+                                   End Sub)
+        Using dev As New DeviceHost(DeviceType.StocktakeScannerV2)
+            RunMain(Sub(frm)
+                        SyncFromMenu(frm, dev, frm.mnuDeviceUpdateStocktake)
+                        dev.Scan("810,2,5")
+                        frm.mnuFileExport.PerformClick()
+                        SyncFromMenu(frm, dev, frm.mnuDeviceUpdateStocktakeFinal)
+                    End Sub)
+            Using scClient As New SyncClient(dev.Endpoint, dev.Type)
+                Assert.Equal(Guid.Empty, scClient.GetStocktakeID())
+            End Using
+        End Using
+        Assert.Equal(frmSyncMismatch.MismatchType.Completed, mtShown)
+        Database.Database.Initialize(ms_strConnection)
+        Assert.False(Database.Database.GetStocktake(stStocktake.StocktakeID).Completed)
+        Assert.Equal(5, Database.Database.StStockLevels.Single(Function(l) l.ItemID = Item(stStocktake, "810").ItemID).Count)
     End Sub
 
     <Fact>

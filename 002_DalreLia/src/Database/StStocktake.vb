@@ -151,12 +151,12 @@ Namespace Database
       End Property
 
       ''' <summary>
-      ''' The stocktake that devices may be synced with: active and not yet completed, the same
-      ''' test Sync uses to find the current local stocktake.
+      ''' The selected (active) stocktake, completed or not. Sync finds the stocktake it sends to
+      ''' devices with its own test (active and not completed).
       ''' </summary>
       Public ReadOnly Property Current() As Boolean
          Get
-            Return Me.m_blnActive AndAlso Not Me.m_blnCompleted
+            Return Me.m_blnActive
          End Get
       End Property
 
