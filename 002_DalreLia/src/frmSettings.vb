@@ -28,6 +28,13 @@ Public Class frmSettings
 
   End Sub
 
+  Private Sub butCancel_Click(sender As Object, e As EventArgs) Handles butCancel.Click
+
+    ' The button's DialogResult closes only a dialog; the tray's Configure shows this form modeless.
+    Close()
+
+  End Sub
+
 
   Private Sub LoadSettings()
 

@@ -34,6 +34,19 @@ Public Class SettingsTests
         For Each piProp In apiProps
             Assert.Equal(piProp.GetValue(csSaved), piProp.GetValue(csLoaded))
         Next
+        ' Configure... from the tray shows the form modeless: Cancel closes it and saves nothing.
+        UseNewDatabase()
+        Dim frmShown As frmSettings = Nothing
+        Ui.Run(Sub()
+                   TaskScheduler = New Scheduler()
+                   GetType(modMain).GetMethod("m_stiTray_ConfigureClicked", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Static).Invoke(Nothing, {Nothing, EventArgs.Empty})
+                   frmShown = Application.OpenForms.OfType(Of frmSettings)().Single()
+                   frmShown.txtImportPath.Text = "changed"
+                   frmShown.butCancel.PerformClick()
+                   TaskScheduler = Nothing
+               End Sub)
+        Assert.True(frmShown.IsDisposed)
+        Assert.Equal(csSaved.ImportPath, clsSettings.LoadSettings().ImportPath)
     End Sub
 
     <Fact>
