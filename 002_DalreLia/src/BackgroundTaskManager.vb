@@ -227,7 +227,11 @@ Public Class BackgroundTaskManager
 		If m_blnDisposed = False Then
 			If disposing Then
 				m_mreExitRequested.Set()
-				m_mreThreadExited.WaitOne()
+				' The worker may be waiting for this thread to run a completion or error handler, so
+				' messages are pumped while it finishes.
+				Do Until m_mreThreadExited.WaitOne(50)
+					Windows.Forms.Application.DoEvents()
+				Loop
 
 				m_areTaskAdded.Dispose()
 				m_mreExitRequested.Dispose()

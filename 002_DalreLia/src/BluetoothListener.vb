@@ -82,10 +82,12 @@ Public Class BluetoothListener
                 ' Raise Event.
                 Try
                     ' Handlers run on the listener thread, not the UI thread, and their exceptions
-                    ' are swallowed so the loop keeps accepting. The handler owns the client; it
-                    ' is never closed here.
+                    ' are swallowed so the loop keeps accepting. The handlers are done with the
+                    ' client when they return, so it is closed then.
                     RaiseEvent ConnectionReceived(Me, New ConnectionReceivedEventArgs(bDevice))
                 Catch
+                Finally
+                    bDevice.Close()
                 End Try
             Loop
         Catch

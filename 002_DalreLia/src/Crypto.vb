@@ -6,29 +6,18 @@ Public Class Crypto
     Private Const HASH_SIZE As Integer = 32
 
     ''' <summary>
-    ''' Generate an SHA1 hash for the provided password.
+    ''' Generate a salted PBKDF2 hash for the provided password.
     ''' </summary>
     ''' <param name="strPassword">Provided password</param>
-    ''' <returns>Base64 string representation of message digest</returns>
+    ''' <returns>Base64 string representation of the salt followed by the hash</returns>
     Public Shared Function GeneratePasswordHash(ByVal strPassword As String) As String
 
-        ' Convert the input string to a byte array and compute the hash (Microsoft strings are Unicode, we don't want
-        ' to use the BOM to store something which is not part of the clear text password so use UTF8 without BOM, 
-        ' the hash should also be considered Base64 data when we use it so it's important not to intersperse role 
-        ' clear text or random data which we might want for salting)
-        Dim encEncoding As Text.UTF8Encoding = New Text.UTF8Encoding(False)
-        Dim abytPassword As Byte() = encEncoding.GetBytes(strPassword)
-
-        Dim abytHash As Byte()
-
-        Using cpComputeHash As SHA1Managed = New SHA1Managed
-
-            abytHash = cpComputeHash.ComputeHash(abytPassword)
-
-        End Using
+        ' A random salt and a slow derived hash, so a leaked stored hash can't be looked up or
+        ' cheaply brute forced; the salt is stored in front of the hash in the same Base64 string
+        Dim abytSalt As Byte() = GenerateSalt()
 
         ' Convert the output hash to a base64 password and return it
-        Return Convert.ToBase64String(abytHash)
+        Return Convert.ToBase64String(abytSalt.Concat(HashPassword(strPassword, abytSalt)).ToArray())
 
     End Function
 
@@ -61,6 +50,12 @@ Public Class Crypto
         Catch ex As FormatException
             Return False
         End Try
+
+        ' A hash stored before salting is the bare SHA1 digest; anything else is salt then hash
+        If abytStoredHash.Length > abytHash.Length Then
+            abytHash = HashPassword(strPassword, abytStoredHash.Take(HASH_SIZE).ToArray())
+            abytStoredHash = abytStoredHash.Skip(HASH_SIZE).ToArray()
+        End If
 
         Return CompareHashes(abytHash, abytStoredHash)
 

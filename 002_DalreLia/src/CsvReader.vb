@@ -59,8 +59,9 @@ Public Class CsvReader
     Public Function ReadTable() As DataTable
         Dim datTable As New DataTable
 
-        ' Header text becomes the column names. A repeated header name makes Columns.Add throw.
-        If IncludeHeaders Then
+        ' Header text becomes the column names. A repeated header name makes Columns.Add throw. An
+        ' empty stream gives an empty table.
+        If IncludeHeaders AndAlso Not m_srReader.EndOfStream Then
             Dim strLine() As String = ReadLine()
             For Each strField As String In strLine
                 datTable.Columns.Add(strField, GetType(String))

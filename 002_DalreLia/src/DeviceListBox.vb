@@ -92,15 +92,24 @@ Public Class DeviceListBox
 
 #Region "Methods"
     ''' <summary>
-    ''' Devices already known to discovery are added once the handle exists. Devices found later
-    ''' arrive through the DeviceDiscovered event.
+    ''' Devices already known to discovery are added once the handle exists, unless already listed,
+    ''' as they are when the handle is recreated or were discovered before it existed. Devices
+    ''' found later arrive through the DeviceDiscovered event.
     ''' </summary>
     Protected Overrides Sub OnHandleCreated(e As EventArgs)
         MyBase.OnHandleCreated(e)
 
         If m_dmDiscovery IsNot Nothing Then
-            Items.AddRange(m_dmDiscovery.GetCurrentDeviceList())
+            Items.AddRange(m_dmDiscovery.GetCurrentDeviceList().Where(Function(dDevice) Not Items.Contains(dDevice)).ToArray())
         End If
+    End Sub
+
+    ''' <summary>
+    ''' Releases the shared discovery manager's events, which would otherwise keep a disposed list.
+    ''' </summary>
+    Protected Overrides Sub Dispose(disposing As Boolean)
+        If disposing Then m_dmDiscovery = Nothing
+        MyBase.Dispose(disposing)
     End Sub
 
     ''' <summary>

@@ -130,8 +130,8 @@ Public Class DiscoveryClient
         If piaPIA.Address.AddressFamily <> AddressFamily.InterNetwork Then Continue For
 
         ' A failure on one address, such as a bind conflict, is ignored so the remaining addresses
-        ' still get the probe. A client whose bind failed is never cached, so that address is
-        ' tried again on the next probe.
+        ' still get the probe. A client whose bind failed is closed and never cached, so that
+        ' address is tried again on the next probe.
         Try
           '' Check if an existing client exists (for reuse)
           Dim ucClient As UdpClient
@@ -146,8 +146,13 @@ Public Class DiscoveryClient
             ucClient.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.ReuseAddress, True)
             ucClient.Client.SetSocketOption(SocketOptionLevel.Socket, SocketOptionName.Broadcast, True)
 
-            '' Bind the client to the server port
-            ucClient.Client.Bind(New IPEndPoint(piaPIA.Address, intPort))
+            '' Bind the client to the server port; a client that can't bind is closed
+            Try
+              ucClient.Client.Bind(New IPEndPoint(piaPIA.Address, intPort))
+            Catch
+              ucClient.Close()
+              Throw
+            End Try
 
             '' Add it to the cache
             m_dicClients.Add(piaPIA.Address, ucClient)

@@ -110,9 +110,12 @@ Public Class Scheduler
 
     Private Function CheckSchedule(dtLastTriggerCheck As Date, dtNow As Date, ByRef dtNextTrigger As Date) As Boolean
         ' Fires when the trigger lies after the last check and no later than now. The open lower
-        ' end stops one trigger firing on two ticks, and the trigger then moves one day on.
+        ' end stops one trigger firing on two ticks, and the trigger then moves on by whole days
+        ' until it is past now, also after the timer was off or the machine asleep for days.
         If dtNextTrigger > dtLastTriggerCheck AndAlso dtNextTrigger <= dtNow Then
-            dtNextTrigger = dtNextTrigger.AddDays(1)
+            Do
+                dtNextTrigger = dtNextTrigger.AddDays(1)
+            Loop Until dtNextTrigger > dtNow
 
             Return True
         Else

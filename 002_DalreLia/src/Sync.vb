@@ -96,6 +96,7 @@ Public Class Sync
 	''' </summary>
 	Public Sub Process()
 		m_intStage = 0
+		m_intStageMax = 0
 		If SyncStocktake Then
 			' Every stocktake branch below advances m_intStage exactly three times and products
 			' twice. Keep these totals in step if steps are added or removed.

@@ -79,9 +79,14 @@ Public Class SyncClient
   m_ieEndpoint = ieEndpoint
   m_dtDeviceType = dtDeviceType
 
-  ' Connect to the server
+  ' Connect to the server; a client that fails to connect is closed
   m_tcClient = New System.Net.Sockets.TcpClient
-  m_tcClient.Connect(m_ieEndpoint)
+  Try
+   m_tcClient.Connect(m_ieEndpoint)
+  Catch
+   m_tcClient.Close()
+   Throw
+  End Try
 
   m_nsStream = m_tcClient.GetStream
  End Sub
@@ -104,7 +109,14 @@ Public Class SyncClient
   If m_tcClient IsNot Nothing Then Throw New Exception("Sync client is already connected")
 
   m_tcClient = New System.Net.Sockets.TcpClient
-  m_tcClient.Connect(m_ieEndpoint)
+  Try
+   m_tcClient.Connect(m_ieEndpoint)
+  Catch
+   ' A failed attempt leaves the client unconnected, so Connect can be called again
+   m_tcClient.Close()
+   m_tcClient = Nothing
+   Throw
+  End Try
 
   m_nsStream = m_tcClient.GetStream
  End Sub

@@ -60,11 +60,17 @@ Public Class frmDotCalculator
         If Decimal.TryParse(txtDots.Text, decValue) Then
             m_blnUpdating = True
 
-            ' Rounds halves to even (2.5 gives 2); values beyond Int32 throw OverflowException.
-            m_intDots = Convert.ToInt32(decValue)
-            UpdateValues(decValue, ValueSource.Dots)
-
-            m_blnUpdating = False
+            Try
+                ' Rounds halves to even (2.5 gives 2); values beyond Int32 are refused like text
+                ' that doesn't parse.
+                m_intDots = Convert.ToInt32(decValue)
+                UpdateValues(decValue, ValueSource.Dots)
+            Catch ex As OverflowException
+                butOk.Enabled = False
+                Return
+            Finally
+                m_blnUpdating = False
+            End Try
 
             butOk.Enabled = True
         Else
@@ -80,9 +86,15 @@ Public Class frmDotCalculator
         If Decimal.TryParse(txtInches.Text, decValue) Then
             m_blnUpdating = True
 
-            UpdateValues(decValue, ValueSource.Inches)
-
-            m_blnUpdating = False
+            Try
+                ' A value whose dots fall beyond Int32 is refused like text that doesn't parse.
+                UpdateValues(decValue, ValueSource.Inches)
+            Catch ex As OverflowException
+                butOk.Enabled = False
+                Return
+            Finally
+                m_blnUpdating = False
+            End Try
 
             butOk.Enabled = True
         Else
@@ -98,9 +110,15 @@ Public Class frmDotCalculator
         If Decimal.TryParse(txtMillimeters.Text, decValue) Then
             m_blnUpdating = True
 
-            UpdateValues(decValue, ValueSource.Millimeters)
-
-            m_blnUpdating = False
+            Try
+                ' A value whose dots fall beyond Int32 is refused like text that doesn't parse.
+                UpdateValues(decValue, ValueSource.Millimeters)
+            Catch ex As OverflowException
+                butOk.Enabled = False
+                Return
+            Finally
+                m_blnUpdating = False
+            End Try
 
             butOk.Enabled = True
         Else

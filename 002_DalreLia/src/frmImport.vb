@@ -384,9 +384,13 @@ Public Class frmImport
                                 Dim intCurrentRecord As Integer = 0
 
                                 For Each rowItem As DataRow In dtStockItems.Rows
-                                    ' Cancellation is checked only here and in the code loop; the
-                                    ' work outside the loops runs to the end either way.
-                                    If m_bwImport.CancellationPending Then Exit For
+                                    ' Cancellation is checked only here and in the code loop; a
+                                    ' cancelled import saves no more, moves no file and reports
+                                    ' no success.
+                                    If m_bwImport.CancellationPending Then
+                                        e.Result = New ImportWorkerResult(False, Nothing)
+                                        Return
+                                    End If
 
                                     If Not dctItems.ContainsKey(CType(rowItem("Item Code"), String)) Then
                                         Dim stItem As StStockItem = New StStockItem
@@ -400,6 +404,8 @@ Public Class frmImport
                                         stItem.IsPromotion = (CStr(rowItem("Price Flag")) = "P")
                                         stItem.FreezeQuantity = rowItem("Freeze Quantity")
                                         rblStockItems.Add(stItem)
+                                        ' A code repeated further down the file updates this item.
+                                        dctItems.Add(stItem.Code, stItem)
                                     Else
                                         Dim stItem As StStockItem = dctItems(CType(rowItem("Item Code"), String))
                                         stItem.Description = rowItem("Stock Description")
@@ -424,10 +430,8 @@ Public Class frmImport
                                 'We now have a built, updated, resolved stock items table.
                                 'Build a dictionary that links code to item ID for determining what to do with the imported codes.
                                 For Each stItem In rblStockItems
-                                    ' A code repeated in the stock CSV creates two new items
-                                    ' above, because dctItems only holds items that existed before
-                                    ' this import. The second Add here then throws, and the code
-                                    ' step fails after the items were already saved.
+                                    ' Each code is here once, since a code repeated in the stock
+                                    ' CSV updates the item its first row made.
                                     dctExCodes.Add(stItem.Code, stItem.ItemID)
                                 Next
 
@@ -438,7 +442,10 @@ Public Class frmImport
                                 intCurrentRecord = 0
 
                                 For Each rowCode As DataRow In dtStockCodes.Rows
-                                    If m_bwImport.CancellationPending Then Exit For
+                                    If m_bwImport.CancellationPending Then
+                                        e.Result = New ImportWorkerResult(False, Nothing)
+                                        Return
+                                    End If
 
                                     ' Codes whose Stock Code matches no item in this stocktake are
                                     ' dropped without notice.
@@ -557,7 +564,7 @@ Public Class frmImport
     ''' <summary>Form closed.</summary>
     Private Sub frmImport_FormClosed(sender As Object, e As FormClosedEventArgs) Handles MyBase.FormClosed
         ' CancelAsync only sets CancellationPending. The worker checks it only at the top of its
-        ' two row loops, so saving and moving files carry on after the form has closed.
+        ' two row loops, and from there saves and moves nothing more.
         If m_bwImport.IsBusy Then
             m_bwImport.CancelAsync()
         End If

@@ -223,6 +223,7 @@ Partial Public Class frmMain
 
             ScanDataRow.LocationRowParent.Adjusted = True
             ScanDataRow.LocationRowParent.ItemRow.Adjusted = True
+            ScanDataRow.LocationRowParent.ItemRow.Count += DifferenceCount
 
         End If
 

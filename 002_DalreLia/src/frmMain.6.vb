@@ -32,12 +32,12 @@ Partial Public Class frmMain
 
             BackgroundTasks.EnqueueTask(
                 Sub()
-                    ' This starts False and stays False for devices without stocktake support. The
-                    ' final product push below therefore follows only a successful stocktake
-                    ' update.
+                    ' This starts False and stays False for devices without stocktake support, or
+                    ' when no stocktake sync was asked for. The final product push below therefore
+                    ' follows only a successful stocktake update.
                     Dim blnCompletedOK As Boolean
 
-                    If dDevice.DeviceType = DeviceType.StocktakeScanner OrElse dDevice.DeviceType = DeviceType.StocktakeScannerV2 OrElse dDevice.DeviceType = DeviceType.CombinedStocktakeShelfLabel Then
+                    If blnStocktake AndAlso (dDevice.DeviceType = DeviceType.StocktakeScanner OrElse dDevice.DeviceType = DeviceType.StocktakeScannerV2 OrElse dDevice.DeviceType = DeviceType.CombinedStocktakeShelfLabel) Then
                         ' Check that the stocktake is valid.
                         If Not (m_sStocktake Is Nothing) AndAlso m_sStocktake.Current Then
                             blnCompletedOK = UpdateStocktake(dDevice, m_sStocktake, blnFinal, blnStocktake)

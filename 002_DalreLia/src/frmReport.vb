@@ -40,6 +40,14 @@ Public Class frmReport
     End Sub
 
 
+    ' The report document holds the engine's handles and temporary files until disposed.
+    Private Sub frmReport_FormClosed(sender As Object, e As FormClosedEventArgs) Handles Me.FormClosed
+
+        If m_rdReport IsNot Nothing Then m_rdReport.Dispose()
+
+    End Sub
+
+
     Private Function GetLocalPath() As String
 
         Return New FileInfo(System.Reflection.Assembly.GetExecutingAssembly.Location).DirectoryName

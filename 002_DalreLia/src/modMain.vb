@@ -316,6 +316,9 @@ Public Module modMain
             strFileName = IO.Path.GetFileName(strFilePath)
 
             Try
+                ' A file of the same name already completed is replaced, or this one would stay
+                ' behind and be imported again.
+                File.Delete(IO.Path.Combine(Settings.StockFilesCompletedPath, strFileName))
                 File.Move(IO.Path.Combine(Settings.StockFilesImportPath, strFileName), IO.Path.Combine(Settings.StockFilesCompletedPath, strFileName))
             Catch
 
@@ -403,7 +406,7 @@ Public Module modMain
             With oSyncManager
                 .UseDatabaseDownload = (intDeviceType = DeviceType.StocktakeScanner OrElse intDeviceType = DeviceType.StocktakeScannerV2 OrElse intDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse intDeviceType = DeviceType.ShelfLabelPrinterV2)
                 .SyncStocktake = (intDeviceType = DeviceType.StocktakeScanner OrElse intDeviceType = DeviceType.StocktakeScannerV2 OrElse intDeviceType = DeviceType.CombinedStocktakeShelfLabel)
-                .SyncProducts = (intDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse intDeviceType = DeviceType.ShelfLabelPrinterV2 OrElse intDeviceType = DeviceType.CombinedStocktakeShelfLabel)
+                .SyncProducts = (intDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse intDeviceType = DeviceType.ShelfLabelPrinterV2 OrElse intDeviceType = DeviceType.PriceCheckKiosk OrElse intDeviceType = DeviceType.ShelfLabelPrinter)
                 .StocktakeFinalSync = False
 
                 .DeviceType = intDeviceType

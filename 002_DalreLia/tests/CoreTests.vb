@@ -30,7 +30,8 @@ Public Class CoreTests
         Assert.False(Crypto.CompareHashes(Crypto.HashPassword("secret", abytSalt), Crypto.HashPassword("Secret", abytSalt)))
         Assert.Null(Crypto.HashPassword("secret", New Byte(6) {}))
         Assert.False(Crypto.CompareHashes(New Byte() {1, 2, 3}, New Byte() {1, 2}))
-        Assert.Equal(Convert.ToBase64String(Security.Cryptography.SHA1.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("pw"))), Crypto.GeneratePasswordHash("pw"))
+        ' The supervisor hash is salted: the same password hashes differently each time.
+        Assert.NotEqual(Crypto.GeneratePasswordHash("pw"), Crypto.GeneratePasswordHash("pw"))
     End Sub
 
 End Class

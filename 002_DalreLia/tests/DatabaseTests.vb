@@ -39,10 +39,17 @@ Public Class DatabaseTests
             Assert.Equal(New Object() {DeviceType.PriceCheckKiosk, "Kiosk", "192.168.1.20", 5000}, New Object() {dLoaded.DeviceType, dLoaded.DeviceName, dLoaded.SyncHost.ToString, dLoaded.SyncPort})
             dLoaded.SyncHost = Net.IPAddress.Parse("10.0.0.254")
             rblDevices.Remove(rblDevices.Single(Function(d) d.DeviceID = dGone.DeviceID))
+            ' A save that fails on a later record (a new device with no host yet) rolls back and keeps every change for
+            ' the next save.
+            Dim dNew As New Database.Device With {.DeviceName = "New"}
+            rblDevices.Add(dNew)
+            Assert.ThrowsAny(Of Exception)(Sub() Database.Device.Save(rblDevices, scConnection))
+            dNew.SyncHost = Net.IPAddress.Loopback
             Database.Device.Save(rblDevices, scConnection)
             rblDevices = Database.Device.Load(scConnection)
             Assert.Equal(New Byte() {10, 0, 0, 254}, rblDevices.Single(Function(d) d.DeviceID = dKept.DeviceID).SyncHost.GetAddressBytes)
             Assert.DoesNotContain(rblDevices, Function(d) d.DeviceID = dGone.DeviceID)
+            Assert.Contains(rblDevices, Function(d) d.DeviceID = dNew.DeviceID)
         End Using
     End Sub
 
@@ -62,8 +69,21 @@ Public Class DatabaseTests
             pLoaded.CurrentPrice = Nothing
             pLoaded.PromoEndDate = Nothing
             rblProducts.Remove(rblProducts.Single(Function(p) p.ProductCode = pPlain.ProductCode))
-            rblBarcodes.Single(Function(b) b.Barcode = sbKept.Barcode).ProductCode = pPromo.ProductCode
+            ' An edited barcode replaces the stored one.
+            Dim sbLoaded = rblBarcodes.Single(Function(b) b.Barcode = sbKept.Barcode)
+            sbLoaded.ProductCode = pPromo.ProductCode
+            sbLoaded.Barcode = NewKey()
             rblBarcodes.Remove(rblBarcodes.Single(Function(b) b.Barcode = sbGone.Barcode))
+            ' A save that fails on a later record (a new one whose key is taken) rolls back and keeps every change for
+            ' the next save.
+            Dim pNew As New Database.SmProduct(pPromo.ProductCode, "New", 1D, Nothing, "", "", Nothing, Nothing)
+            Dim sbNew As New Database.SmBarcode(sbLoaded.Barcode, pPromo.ProductCode)
+            rblProducts.Add(pNew)
+            rblBarcodes.Add(sbNew)
+            Assert.ThrowsAny(Of Exception)(Sub() Database.SmProduct.Save(rblProducts, scConnection))
+            Assert.ThrowsAny(Of Exception)(Sub() Database.SmBarcode.Save(rblBarcodes, scConnection))
+            pNew.ProductCode = NewKey()
+            sbNew.Barcode = NewKey()
             Database.SmProduct.Save(rblProducts, scConnection)
             Database.SmBarcode.Save(rblBarcodes, scConnection)
             rblProducts = Database.SmProduct.Load(scConnection)
@@ -71,8 +91,10 @@ Public Class DatabaseTests
             pLoaded = rblProducts.Single(Function(p) p.ProductCode = pPromo.ProductCode)
             Assert.False(pLoaded.CurrentPrice.HasValue OrElse pLoaded.PromoEndDate.HasValue)
             Assert.DoesNotContain(rblProducts, Function(p) p.ProductCode = pPlain.ProductCode)
-            Assert.Equal(pPromo.ProductCode, rblBarcodes.Single(Function(b) b.Barcode = sbKept.Barcode).ProductCode)
-            Assert.DoesNotContain(rblBarcodes, Function(b) b.Barcode = sbGone.Barcode)
+            Assert.Contains(rblProducts, Function(p) p.ProductCode = pNew.ProductCode)
+            Assert.Equal(pPromo.ProductCode, rblBarcodes.Single(Function(b) b.Barcode = sbLoaded.Barcode).ProductCode)
+            Assert.DoesNotContain(rblBarcodes, Function(b) b.Barcode = sbKept.Barcode OrElse b.Barcode = sbGone.Barcode)
+            Assert.Contains(rblBarcodes, Function(b) b.Barcode = sbNew.Barcode)
         End Using
     End Sub
 
@@ -96,6 +118,16 @@ Public Class DatabaseTests
             slLoaded.Count = 13
             rblStocktakes.Remove(rblStocktakes.Single(Function(s) s.StocktakeID = stGone.StocktakeID))
             rblLevels.Remove(rblLevels.Single(Function(l) l.LevelID = slGone.LevelID))
+            ' A save that fails on a later record (a new one whose time is not set) rolls back and keeps every change
+            ' for the next save.
+            Dim stNew As New Database.StStocktake With {.StoreCode = "S1", .StocktakeCode = "T2", .FreezeDate = #3/4/2024#}
+            Dim slNew As New Database.StStockLevel With {.User = "cy", .ItemID = 9, .Location = "C3", .Count = 1}
+            rblStocktakes.Add(stNew)
+            rblLevels.Add(slNew)
+            Assert.ThrowsAny(Of Exception)(Sub() Database.StStocktake.Save(rblStocktakes, scConnection))
+            Assert.ThrowsAny(Of Exception)(Sub() Database.StStockLevel.Save(rblLevels, scConnection))
+            stNew.ImportTimestamp = #3/4/2024#
+            slNew.Timestamp = #3/4/2024#
             Database.StStocktake.Save(rblStocktakes, scConnection)
             Database.StStockLevel.Save(rblLevels, scConnection)
             rblStocktakes = Database.StStocktake.Load(scConnection)
@@ -105,6 +137,8 @@ Public Class DatabaseTests
             Assert.DoesNotContain(rblStocktakes, Function(s) s.StocktakeID = stGone.StocktakeID)
             Assert.Equal(13, rblLevels.Single(Function(l) l.LevelID = slKept.LevelID).Count)
             Assert.DoesNotContain(rblLevels, Function(l) l.LevelID = slGone.LevelID)
+            Assert.Contains(rblStocktakes, Function(st) st.StocktakeID = stNew.StocktakeID)
+            Assert.Contains(rblLevels, Function(l) l.LevelID = slNew.LevelID)
         End Using
     End Sub
 
@@ -128,10 +162,24 @@ Public Class DatabaseTests
             scLoaded.Code = "9300003"
             rblItems.Remove(rblItems.Single(Function(i) i.ItemID = siGone.ItemID))
             rblCodes.Remove(rblCodes.Single(Function(c) c.CodeID = scGone.CodeID))
+            ' A save that fails on a later record (a new one with no code) rolls back and keeps every change for the
+            ' next save; the new records then get keys that exist.
+            Dim siNew As New Database.StStockItem(0, gStocktakeID, "300", "New", 1D, False, 0), siNoCode As New Database.StStockItem With {.StocktakeID = gStocktakeID, .Description = "No code"}
+            Dim scNew As New Database.StStockCode(0, siKept.ItemID, "9300004"), scNoCode As New Database.StStockCode With {.ItemID = siKept.ItemID}
+            rblItems.Add(siNew)
+            rblItems.Add(siNoCode)
+            rblCodes.Add(scNew)
+            rblCodes.Add(scNoCode)
+            Assert.ThrowsAny(Of Exception)(Sub() Database.StStockItem.Save(rblItems, scConnection))
+            Assert.ThrowsAny(Of Exception)(Sub() Database.StStockCode.Save(rblCodes, scConnection))
+            siNoCode.Code = "400"
+            scNoCode.Code = "9300005"
             Database.StStockItem.Save(rblItems, scConnection)
             Database.StStockCode.Save(rblCodes, scConnection)
             rblItems = Database.StStockItem.Load(scConnection)
             rblCodes = Database.StStockCode.Load(scConnection)
+            Assert.Equal("300", rblItems.Single(Function(i) i.ItemID = siNew.ItemID).Code)
+            Assert.Equal("9300004", rblCodes.Single(Function(c) c.CodeID = scNew.CodeID).Code)
             Assert.Equal(9.99D, rblItems.Single(Function(i) i.ItemID = siKept.ItemID).Price)
             Assert.Equal("9300003", rblCodes.Single(Function(c) c.CodeID = scKept.CodeID).Code)
             Assert.DoesNotContain(rblItems, Function(i) i.ItemID = siGone.ItemID)
@@ -156,6 +204,15 @@ Public Class DatabaseTests
             ssLoaded = Database.SettingsStore.Load(scConnection)
             Assert.Equal(75, ssLoaded.UploadBatchSize)
             Assert.Null(ssLoaded.CurrentStocktakeID)
+            ' Saved where the culture writes dates with other separators, the time still loads.
+            Dim ciKept = Threading.Thread.CurrentThread.CurrentCulture
+            Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+            Try
+                ssLoaded.Save(scConnection)
+            Finally
+                Threading.Thread.CurrentThread.CurrentCulture = ciKept
+            End Try
+            Assert.Equal(#2/29/2024 11:59:58 PM#, Database.SettingsStore.Load(scConnection).LastStockFilesImportTimestamp)
         End Using
     End Sub
 

@@ -67,6 +67,11 @@ Public Class DeviceConfigTests
                        Assert.Equal({"100", "0.5", "12.7", "100", "True"}, Enter(frmCalculator, frmCalculator.txtInches, "0.5"))
                        Assert.Equal({"250", "1.25", "31.75", "250", "True"}, Enter(frmCalculator, frmCalculator.txtDots, "250"))
                        Assert.Equal({"x", "1.25", "31.75", "250", "False"}, Enter(frmCalculator, frmCalculator.txtDots, "x"))
+                       ' Dots, or inches whose dots, beyond the integer range are refused like text; later entries convert.
+                       Assert.Equal("False", Enter(frmCalculator, frmCalculator.txtDots, "99999999999")(4))
+                       Assert.Equal({"100", "0.5", "12.7", "100", "True"}, Enter(frmCalculator, frmCalculator.txtDots, "100"))
+                       Assert.Equal("False", Enter(frmCalculator, frmCalculator.txtInches, "99999999999")(4))
+                       Assert.Equal({"200", "1", "25.4", "200", "True"}, Enter(frmCalculator, frmCalculator.txtInches, "1"))
                    End Using
                End Sub)
     End Sub

@@ -129,6 +129,47 @@ Public Class DeviceSyncTests
     End Sub
 
     <Fact>
+    Public Sub SyncClientConnectsAgainAfterAFailedAttempt()
+        Dim tlDevice As New Sockets.TcpListener(IPAddress.Loopback, 0)
+        tlDevice.Start()
+        Dim iepDevice = CType(tlDevice.LocalEndpoint, IPEndPoint)
+        Using scClient As New SyncClient(iepDevice, DeviceType.PriceCheckKiosk)
+            scClient.Disconnect()
+            tlDevice.Stop()
+            Assert.ThrowsAny(Of Sockets.SocketException)(Sub() scClient.Connect())
+            tlDevice = New Sockets.TcpListener(iepDevice)
+            tlDevice.Start()
+            scClient.Connect()
+            tlDevice.AcceptTcpClient().Close()
+        End Using
+        tlDevice.Stop()
+    End Sub
+
+    <Fact>
+    Public Sub DeviceListShowsEachKnownDeviceOnceAlsoWhenItsHandleIsRecreated()
+        ' A discovery manager holding one device, made without its constructor, which would start broadcasting.
+        Dim dmDiscovery = CType(Runtime.Serialization.FormatterServices.GetUninitializedObject(GetType(DiscoveryManager)), DiscoveryManager)
+        GetType(DiscoveryManager).GetField("m_lstDevices", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).SetValue(dmDiscovery,
+            New List(Of Device) From {New Device With {.DeviceID = Guid.NewGuid, .DeviceType = DeviceType.PriceCheckKiosk, .MachineName = "Kiosk", .SyncEndpoint = New IPEndPoint(IPAddress.Loopback, 7100)}})
+        Dim aintCounts(1) As Integer
+        modMain.Discovery = dmDiscovery
+        Try
+            Ui.Run(Sub()
+                       Using frmList As New Form, dlbDevices As New DeviceListBox
+                           frmList.Controls.Add(dlbDevices)
+                           frmList.Show()
+                           aintCounts(0) = dlbDevices.Items.Count
+                           GetType(Control).GetMethod("RecreateHandle", Reflection.BindingFlags.NonPublic Or Reflection.BindingFlags.Instance).Invoke(dlbDevices, Nothing)
+                           aintCounts(1) = dlbDevices.Items.Count
+                       End Using
+                   End Sub)
+        Finally
+            modMain.Discovery = Nothing
+        End Try
+        Assert.Equal({1, 1}, aintCounts)
+    End Sub
+
+    <Fact>
     Public Sub DiscoveryRepliesOfEveryDeviceTypeParse()
         Dim gStocktake As Guid = Guid.NewGuid(), dtProducts As New Date(2025, 6, 1, 10, 30, 0)
         For Each dtType As DeviceType In {DeviceType.StocktakeScanner, DeviceType.PriceCheckKiosk, DeviceType.ShelfLabelPrinter, DeviceType.CombinedStocktakeShelfLabel, DeviceType.ShelfLabelPrinterV2, DeviceType.StocktakeScannerV2}

@@ -292,6 +292,16 @@ Public Class ProductJobTests
         TaskScheduler.StockFilesImportTriggerTime = tsLater
         Assert.Equal(Date.Today + tsLater, CDate(fiNext.GetValue(TaskScheduler)))
         Assert.Equal(tsLater, Database.SettingsStore.Load().StockFilesImportTime)
+        ' Off for days (the timer disabled, the machine asleep): the missed trigger fires once, and the next lies ahead.
+        Dim intImports As Integer
+        AddHandler TaskScheduler.ImportTriggered, Sub() intImports += 1
+        GetType(Scheduler).GetField("m_dtLastTriggerCheck", BindingFlags.NonPublic Or BindingFlags.Instance).SetValue(TaskScheduler, Date.Now.AddDays(-3))
+        fiNext.SetValue(TaskScheduler, Date.Now.AddDays(-2))
+        For intTick = 1 To 2
+            Ui.Run(Sub() GetType(Scheduler).GetMethod("m_tScheduleTimer_Tick", BindingFlags.NonPublic Or BindingFlags.Instance).Invoke(TaskScheduler, {Nothing, EventArgs.Empty}))
+        Next
+        Assert.Equal(1, intImports)
+        Assert.InRange(CDate(fiNext.GetValue(TaskScheduler)), Date.Now, Date.Now.AddDays(1))
     End Sub
 
     <Fact>

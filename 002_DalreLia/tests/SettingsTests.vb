@@ -90,7 +90,11 @@ Public Class SettingsTests
                End Sub)
         Assert.True(blnRight)
         Assert.False(blnOtherCase)
-        Assert.Equal(Crypto.GeneratePasswordHash("Secret1"), strStored)
+        ' Stored as 32 bytes of salt and a 32-byte hash; a bare SHA1 digest stored before salting still verifies.
+        Assert.Equal(64, Convert.FromBase64String(strStored).Length)
+        modMain.Settings.SupervisorPasswordHash = Convert.ToBase64String(Security.Cryptography.SHA1.Create().ComputeHash(Text.Encoding.UTF8.GetBytes("Secret1")))
+        Assert.True(Crypto.VerifyPassword("Secret1"))
+        Assert.False(Crypto.VerifyPassword("secret1"))
         Assert.False(blnEmpty)
         Assert.True(blnAuthenticated)
         Assert.False(blnDialogShown)

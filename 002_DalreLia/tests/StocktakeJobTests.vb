@@ -230,8 +230,9 @@ Public Class StocktakeJobTests
         Assert.Equal({"100001:5000000000011", "100001:5000000000012", "100002:5000000000028"}, Database.Database.GetStockCodes(stStocktake.StocktakeID).Select(Function(c) Database.Database.StStockItems.Single(Function(i) i.ItemID = c.ItemID).Code & ":" & c.Code).OrderBy(Function(s) s).ToArray())
         Levels(stStocktake, "100001,1,4,10:00")
 
-        ' Re-imported: the same stocktake (store and control ID) with one item gone, one changed and one new.
-        WritePair("C1", "20240304", "C1," & m_strStore & ",100001,Milk semi,11,2.05,/C1," & m_strStore & ",100002,Bread,5,2.50,/C1," & m_strStore & ",100004,Butter,3,1.80,",
+        ' Re-imported: the same stocktake (store and control ID) with one item gone, one changed and one new, whose
+        ' code the file repeats: its last row's values are kept.
+        WritePair("C1", "20240304", "C1," & m_strStore & ",100001,Milk semi,11,2.05,/C1," & m_strStore & ",100002,Bread,5,2.50,/C1," & m_strStore & ",100004,Butter,3,1.80,/C1," & m_strStore & ",100004,Butter salted,4,1.90,",
                   "100001,5000000000011/100004,5000000000042")
         Answer(Of frmImport)(Sub(f)
                                  f.lvImport.Items(0).Selected = True
@@ -248,6 +249,7 @@ Public Class StocktakeJobTests
         siMilk = Item(stStocktake, "100001")
         Assert.Equal(New Object() {"Milk semi", 2.05D, False, 11}, New Object() {siMilk.Description, siMilk.Price, siMilk.IsPromotion, siMilk.FreezeQuantity})
         Assert.Equal({"100001", "100002", "100004"}, Database.Database.GetStockItems(stStocktake.StocktakeID).Select(Function(i) i.Code).OrderBy(Function(s) s).ToArray())
+        Assert.Equal(("Butter salted", 4), (Item(stStocktake, "100004").Description, Item(stStocktake, "100004").FreezeQuantity))
         Assert.Equal({"5000000000011", "5000000000042"}, Database.Database.GetStockCodes(stStocktake.StocktakeID).Select(Function(c) c.Code).OrderBy(Function(s) s).ToArray())
         Assert.Equal(4, Directory.GetFiles(Path.Combine(m_strFolder, "done")).Length)
     End Sub
@@ -384,7 +386,7 @@ Public Class StocktakeJobTests
         Assert.InRange(slAdded.Timestamp, Date.UtcNow.AddMinutes(-1), Date.UtcNow)
         Assert.Equal(New Object() {intItemID, "4", "Office", 3, True}, New Object() {drScan("ItemID"), drScan("Location"), drScan("User"), drScan("Count"), drScan("IsAdjustment")})
         Assert.Equal({"4=8*", "6=1", "4=9"}, astrLocations)
-        Assert.Equal({"400=6*", "500=9"}, astrGrid)
+        Assert.Equal({"400=9*", "500=9"}, astrGrid)
         Database.Database.Initialize(ms_strConnection)
         Assert.Single(Database.Database.StStockLevels, Function(l) l.LevelID = slAdded.LevelID AndAlso l.Count = 3)
     End Sub
@@ -447,6 +449,21 @@ Public Class StocktakeJobTests
         Database.Database.Initialize(ms_strConnection)
         Dim slLevel = Database.Database.StStockLevels.Single(Function(l) l.ItemID = Item(stStocktake, "800").ItemID)
         Assert.Equal(("3", 7), (slLevel.Location, slLevel.Count))
+    End Sub
+
+    <Fact>
+    Public Sub ProductListSyncSendsProductsToACombinedDeviceWithNoStocktakeSelected()
+        For Each stOther In Database.Database.StStocktakes
+            stOther.Active = False
+        Next
+        Database.Database.SmProducts.Add(New SmProduct(m_strStore, "Oats 500g", 3.1D, Nothing, "", "", Nothing, Nothing))
+        Save()
+        Using dev As New DeviceHost(DeviceType.CombinedStocktakeShelfLabel)
+            RunMain(Sub(frm) SyncFromMenu(frm, dev, frm.mnuDeviceUpdateProducts), False)
+            Using scDevice As New SQLite.SQLiteConnection(Path.Combine(dev.Folder, "device.db"))
+                Assert.Equal("Oats 500g", scDevice.ExecuteScalar(Of String)("SELECT [Description] FROM [DBProduct] WHERE [ProductCode] = '" & m_strStore & "'"))
+            End Using
+        End Using
     End Sub
 
     <Fact>
@@ -529,6 +546,26 @@ Public Class StocktakeJobTests
         Assert.Equal("Import file contains more than one stocktake.", m_lstMessages(1))
         Assert.Equal("Failed to import stocktake: Conversion from string ""x5"" to type 'Integer' is not valid.", m_lstMessages(2))
         Assert.Equal("Failed to import stocktake: Conversion from type 'DBNull' to type 'String' is not valid.", m_lstMessages(3))
+        Assert.False(Directory.Exists(modMain.Settings.ImportProcessedPath))
+    End Sub
+
+    <Fact>
+    Public Sub ClosingTheImportDialogWhileItRunsStopsTheImportAndLeavesTheFiles()
+        WritePair("CX", "20240305", String.Join("/", Enumerable.Range(300001, 50).Select(Function(i) "CX," & m_strStore & "," & i & ",Item,1,1.00,")), "300001,5000000300001")
+        Dim bwImport As ComponentModel.BackgroundWorker = Nothing
+        Answer(Of frmImport)(Sub(f)
+                                 bwImport = CType(GetType(frmImport).GetProperty("m_bwImport", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(f), ComponentModel.BackgroundWorker)
+                                 f.lvImport.Items(0).Selected = True
+                                 f.butOk.PerformClick()
+                                 f.Close()
+                             End Sub)
+        RunMain(Sub(frm)
+                    frm.mnuFileImport.PerformClick()
+                    Do While bwImport.IsBusy
+                        Application.DoEvents()
+                    Loop
+                End Sub)
+        Assert.Equal(2, Directory.GetFiles(modMain.Settings.ImportPath).Length)
         Assert.False(Directory.Exists(modMain.Settings.ImportProcessedPath))
     End Sub
 

@@ -143,6 +143,19 @@ Public Class SyncRecordTests
         Assert.True(mreDone.WaitOne(20000), "tasks did not finish")
         btmManager.Dispose()
         Assert.Equal({"a1", "c1@ui", "a2", "e2 boom@ui", "a3", "c3@ui"}, lstLog)
+        ' Disposed on the UI thread while a task with a completion handler runs: the handler still runs there, and
+        ' Dispose returns.
+        Dim mreStarted As New Threading.ManualResetEvent(False)
+        Ui.Run(Sub()
+                   btmManager = New BackgroundTaskManager()
+                   btmManager.EnqueueTask(Sub()
+                                              mreStarted.Set()
+                                              Threading.Thread.Sleep(300)
+                                          End Sub, Sub() aLog("c4"))
+                   mreStarted.WaitOne()
+                   btmManager.Dispose()
+               End Sub)
+        Assert.Equal("c4@ui", lstLog.Last())
     End Sub
 
 End Class

@@ -246,8 +246,6 @@ Namespace Database
                             scCommand.ExecuteNonQuery()
                         Next
                     End Using
-
-                    rblRecords.RemovedItems.Clear()
                 End If
 
                 Using scCommandInsert As New SqlCommand("INSERT INTO [Devices] (" &
@@ -292,9 +290,6 @@ Namespace Database
                                 scCommandInsert.Parameters("@SyncPort").Value = smbRecord.m_intSyncPort
 
                                 scCommandInsert.ExecuteNonQuery()
-
-                                smbRecord.m_blnIsNew = False
-                                smbRecord.m_blnIsDirty = False
                             ElseIf smbRecord.m_blnIsDirty Then
                                 scCommandUpdate.Parameters("@DeviceID").Value = smbRecord.m_gDeviceID
                                 scCommandUpdate.Parameters("@DeviceType").Value = CByte(smbRecord.m_dtDeviceType)
@@ -303,17 +298,21 @@ Namespace Database
                                 scCommandUpdate.Parameters("@SyncPort").Value = smbRecord.m_intSyncPort
 
                                 scCommandUpdate.ExecuteNonQuery()
-
-                                smbRecord.m_blnIsNew = False
-                                smbRecord.m_blnIsDirty = False
                             End If
                         Next
                     End Using
                 End Using
 
                 ' If any command throws, Commit is skipped, and disposing the uncommitted
-                ' transaction rolls back all the work done in it.
+                ' transaction rolls back all the work done in it. The removed items and flags are
+                ' cleared only once committed, so a failed Save is sent again.
                 stTransaction.Commit()
+
+                rblRecords.RemovedItems.Clear()
+                For Each smbRecord As Device In rblRecords
+                    smbRecord.m_blnIsNew = False
+                    smbRecord.m_blnIsDirty = False
+                Next
             Finally
                 stTransaction.Dispose()
             End Try

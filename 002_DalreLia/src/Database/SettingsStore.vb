@@ -154,7 +154,8 @@ Public Class SettingsStore
             ' with alpha FF.
             SerializeValue = (CType(objValue, Color).ToArgb And &HFFFFFF).ToString("X6")
         ElseIf piProp.PropertyType Is GetType(Date) Then
-            SerializeValue = CType(objValue, Date).ToString("yyyy/MM/dd HH:mm:ss")
+            ' Invariant separators, as ParseValue reads them back whatever the culture.
+            SerializeValue = CType(objValue, Date).ToString("yyyy/MM/dd HH:mm:ss", CultureInfo.InvariantCulture)
         ElseIf piProp.PropertyType Is GetType(TimeSpan) Then
             ' The default TimeSpan format, for example "06:30:00", is read back by TimeSpan.Parse.
             SerializeValue = CType(objValue, TimeSpan).ToString()

@@ -24,6 +24,9 @@ Namespace Database
 
         Private m_strProductCode As String
 
+        ' The Barcode of the stored row, which an UPDATE matches, so an edited Barcode is saved too.
+        Private m_strStoredBarcode As String
+
         Private m_blnIsNew As Boolean
         Private m_blnIsDirty As Boolean
 
@@ -149,6 +152,7 @@ Namespace Database
                         ' Setting the fields directly means loading raises no events.
                         smbRecord.m_strBarcode = srReader.GetString(0)
                         smbRecord.m_strProductCode = srReader.GetString(1)
+                        smbRecord.m_strStoredBarcode = smbRecord.m_strBarcode
 
                         smbRecord.m_blnIsNew = False
                         smbRecord.m_blnIsDirty = False
@@ -200,8 +204,6 @@ Namespace Database
                             scCommand.ExecuteNonQuery()
                         Next
                     End Using
-
-                    rblRecords.RemovedItems.Clear()
                 End If
 
                 Using scCommandInsert As New SqlCommand("INSERT INTO [smBarcodes] ([Barcode], [ProductCode]) VALUES (@Barcode, @ProductCode)", scConnection, stTransaction)
@@ -210,39 +212,42 @@ Namespace Database
                     scCommandInsert.Parameters.Add("@Barcode", SqlDbType.VarChar, 30)
                     scCommandInsert.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
 
-                    Using scCommandUpdate As New SqlCommand("UPDATE [smBarcodes] SET [ProductCode] = @ProductCode WHERE [Barcode] = @Barcode", scConnection, stTransaction)
+                    Using scCommandUpdate As New SqlCommand("UPDATE [smBarcodes] SET [Barcode] = @Barcode, [ProductCode] = @ProductCode WHERE [Barcode] = @StoredBarcode", scConnection, stTransaction)
                         scCommandUpdate.Parameters.Add("@Barcode", SqlDbType.VarChar, 30)
                         scCommandUpdate.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
+                        scCommandUpdate.Parameters.Add("@StoredBarcode", SqlDbType.VarChar, 30)
 
                         ' New records are inserted whatever their dirty flag. Loaded records are
                         ' written only when dirty, so unchanged ones cost no round trip. The
-                        ' UPDATE matches on Barcode, so Barcode acts as the key and is not
-                        ' rewritten.
+                        ' UPDATE matches the stored Barcode, so an edited Barcode is rewritten.
                         For Each smbRecord As SmBarcode In rblRecords
                             If smbRecord.m_blnIsNew Then
                                 scCommandInsert.Parameters("@Barcode").Value = smbRecord.m_strBarcode
                                 scCommandInsert.Parameters("@ProductCode").Value = smbRecord.m_strProductCode
 
                                 scCommandInsert.ExecuteNonQuery()
-
-                                smbRecord.m_blnIsNew = False
-                                smbRecord.m_blnIsDirty = False
                             ElseIf smbRecord.m_blnIsDirty Then
                                 scCommandUpdate.Parameters("@Barcode").Value = smbRecord.m_strBarcode
                                 scCommandUpdate.Parameters("@ProductCode").Value = smbRecord.m_strProductCode
+                                scCommandUpdate.Parameters("@StoredBarcode").Value = smbRecord.m_strStoredBarcode
 
                                 scCommandUpdate.ExecuteNonQuery()
-
-                                smbRecord.m_blnIsNew = False
-                                smbRecord.m_blnIsDirty = False
                             End If
                         Next
                     End Using
                 End Using
 
                 ' If any command throws, Commit is skipped, and disposing the uncommitted
-                ' transaction rolls back every delete, insert and update made in it.
+                ' transaction rolls back every delete, insert and update made in it. The removed
+                ' items and flags are cleared only once committed, so a failed Save is sent again.
                 stTransaction.Commit()
+
+                rblRecords.RemovedItems.Clear()
+                For Each smbRecord As SmBarcode In rblRecords
+                    smbRecord.m_strStoredBarcode = smbRecord.m_strBarcode
+                    smbRecord.m_blnIsNew = False
+                    smbRecord.m_blnIsDirty = False
+                Next
             Finally
                 stTransaction.Dispose()
             End Try

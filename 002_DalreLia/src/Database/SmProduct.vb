@@ -294,8 +294,6 @@ Namespace Database
                             scCommand01.ExecuteNonQuery()
                         Next
                     End Using
-
-                    rblRecords.RemovedItems.Clear()
                 End If
 
                 Using scCommand01 As New SqlCommand("INSERT INTO [smProducts] ([ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags]) VALUES (@ProductCode, @Description, @Price, @Condition, @PriceFlag, @CurrentPrice, @PromoEndDate, @InfoFlags)", scConnection, stTransaction)
@@ -337,9 +335,6 @@ Namespace Database
                                 ' as an empty string and loads back as one.
                                 scCommand01.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
                                 scCommand01.ExecuteNonQuery()
-
-                                pProduct.m_blnIsNew = False
-                                pProduct.m_blnIsDirty = False
                             ElseIf pProduct.m_blnIsDirty Then
                                 scCommand02.Parameters("@ProductCode").Value = pProduct.m_strProductCode
                                 scCommand02.Parameters("@Description").Value = pProduct.m_strDescription
@@ -350,15 +345,19 @@ Namespace Database
                                 scCommand02.Parameters("@PromoEndDate").Value = If(pProduct.m_dtPromoEndDate.HasValue, CObj(pProduct.m_dtPromoEndDate.Value), DBNull.Value)
                                 scCommand02.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
                                 scCommand02.ExecuteNonQuery()
-
-                                pProduct.m_blnIsNew = False
-                                pProduct.m_blnIsDirty = False
                             End If
                         Next
                     End Using
                 End Using
 
                 stTransaction.Commit()
+
+                ' Cleared only once committed: after a rollback the next Save sends them again.
+                rblRecords.RemovedItems.Clear()
+                For Each pProduct In rblRecords
+                    pProduct.m_blnIsNew = False
+                    pProduct.m_blnIsDirty = False
+                Next
             End Using
         End Sub
 

@@ -266,9 +266,6 @@ Namespace Database
 
                     End Using
 
-                    ' Clear Removed Items
-                    rblRecords.RemovedItems.Clear()
-
                 End If
 
                 ' Create Command
@@ -304,8 +301,6 @@ Namespace Database
 
                                 ' Execute Command and Retrieve Primary Key
                                 scStockCode.m_intCodeID = CInt(scInsertCommand.ExecuteScalar)
-                                scStockCode.m_blnIsNew = False
-                                scStockCode.m_blnIsDirty = False
 
                             ElseIf scStockCode.m_blnIsDirty Then
 
@@ -316,8 +311,6 @@ Namespace Database
 
                                 ' Execute Command
                                 scUpdateCommand.ExecuteNonQuery()
-                                scStockCode.m_blnIsNew = False
-                                scStockCode.m_blnIsDirty = False
 
                             End If
 
@@ -329,6 +322,14 @@ Namespace Database
 
                 ' Commit Transaction
                 scTransaction.Commit()
+
+                ' Clear Removed Items and flags only once committed: after a rollback a record
+                ' stays new, and the next Save inserts it again and takes its new key.
+                rblRecords.RemovedItems.Clear()
+                For Each scStockCode As StStockCode In rblRecords
+                    scStockCode.m_blnIsNew = False
+                    scStockCode.m_blnIsDirty = False
+                Next
 
             End Using
 

@@ -339,9 +339,6 @@ Namespace Database
 
                     End Using
 
-                    ' Clear Removed Items
-                    rblRecords.RemovedItems.Clear()
-
                 End If
 
                 ' Create Command
@@ -389,8 +386,6 @@ Namespace Database
 
                                 ' Execute Command and Retrieve Primary Key
                                 siStockItem.m_intItemID = CInt(scInsertCommand.ExecuteScalar)
-                                siStockItem.m_blnIsNew = False
-                                siStockItem.m_blnIsDirty = False
 
                             ElseIf siStockItem.m_blnIsDirty Then
 
@@ -407,8 +402,6 @@ Namespace Database
 
                                 ' Execute Command
                                 scUpdateCommand.ExecuteNonQuery()
-                                siStockItem.m_blnIsNew = False
-                                siStockItem.m_blnIsDirty = False
 
                             End If
 
@@ -420,6 +413,14 @@ Namespace Database
 
                 ' Commit Transaction
                 scTransaction.Commit()
+
+                ' Clear Removed Items and flags only once committed: after a rollback an item
+                ' stays new, and the next Save inserts it again and takes its new key.
+                rblRecords.RemovedItems.Clear()
+                For Each siStockItem As StStockItem In rblRecords
+                    siStockItem.m_blnIsNew = False
+                    siStockItem.m_blnIsDirty = False
+                Next
 
             End Using
 

@@ -283,7 +283,6 @@ Namespace Database
                      scCommand.ExecuteNonQuery()
                   Next
                End Using
-               rblRecords.RemovedItems.Clear()
             End If
 
             Using scInsertCommand As New SqlCommand("INSERT INTO [stStockLevels] ([LevelID], [User], [ItemID], [Location], [Timestamp], [Count], [IsAdjustment]) " & _
@@ -327,9 +326,6 @@ Namespace Database
                         scInsertCommand.Parameters("@IsAdjustment").Value = slStockLevel.m_blnIsAdjustment
                         scInsertCommand.ExecuteNonQuery()
 
-                        slStockLevel.m_blnIsNew = False
-                        slStockLevel.m_blnIsDirty = False
-
                      ElseIf slStockLevel.m_blnIsDirty Then
                         scUpdateCommand.Parameters("@LevelID").Value = slStockLevel.m_gLevelID
                         scUpdateCommand.Parameters("@User").Value = slStockLevel.m_strUser
@@ -339,9 +335,6 @@ Namespace Database
                         scUpdateCommand.Parameters("@Count").Value = slStockLevel.m_intCount
                         scUpdateCommand.Parameters("@IsAdjustment").Value = slStockLevel.m_blnIsAdjustment
                         scUpdateCommand.ExecuteNonQuery()
-
-                        slStockLevel.m_blnIsNew = False
-                        slStockLevel.m_blnIsDirty = False
                      End If
                   Next
 
@@ -350,6 +343,14 @@ Namespace Database
             End Using
 
             stTransaction.Commit()
+
+            ' Removed items and flags are cleared only once committed, so a rolled-back Save is
+            ' sent again by the next one.
+            rblRecords.RemovedItems.Clear()
+            For Each slStockLevel As StStockLevel In rblRecords
+               slStockLevel.m_blnIsNew = False
+               slStockLevel.m_blnIsDirty = False
+            Next
 
          End Using
 

@@ -259,7 +259,6 @@ Namespace Database
                      scCommand.ExecuteNonQuery()
                   Next
                End Using
-               rblRecords.RemovedItems.Clear()
             End If
 
             Using scInsertCommand As New SqlCommand("INSERT INTO [stStocktakes] ([StocktakeID], [StoreCode], [StocktakeCode], [ImportTimestamp], [FreezeDate], [ExportTimestamp], [Completed], [Active]) " & _
@@ -281,9 +280,6 @@ Namespace Database
                         stStocktake.SetParameters(scUpdateCommand)
                         scUpdateCommand.ExecuteNonQuery()
                      End If
-
-                     stStocktake.m_blnIsNew = False
-                     stStocktake.m_blnIsDirty = False
                   Next
 
                End Using
@@ -291,6 +287,13 @@ Namespace Database
             End Using
 
             stTransaction.Commit()
+
+            ' Cleared only once committed, so a rolled-back Save is sent again by the next one.
+            rblRecords.RemovedItems.Clear()
+            For Each stStocktake As StStocktake In rblRecords
+               stStocktake.m_blnIsNew = False
+               stStocktake.m_blnIsDirty = False
+            Next
 
          End Using
 
