@@ -1,5 +1,6 @@
-' Typed report DataSets filled by the Reports menu handlers (frmMain.2/.3/.4) and read by the report
-' files in Reports\*.rpt. Each has only the table, columns and Add...Row method that the handlers use.
+' Typed report DataSets filled by the Reports menu handlers (frmMain.EventHandlers, .Reports and
+' .ReportsAndScanEdits) and read by the report files in Reports\*.rpt. Each has only the table,
+' columns and Add...Row method that the handlers use.
 
 Public Class StockReportItem
     Inherits DataSet
