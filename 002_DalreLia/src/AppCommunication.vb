@@ -4,7 +4,7 @@ Imports System.Threading
 Public Class AppCommunication : Implements IDisposable
     Public Event Signaled(sender As Object, e As EventArgs)
 
-    Private Const WAIT_HNADLE_NAME As String = "Global\ValtatiaProductManagerWaitHandle"
+    Private Const WAIT_HANDLE_NAME As String = "Global\ValtatiaProductManagerWaitHandle"
     ''' <summary>
     ''' Captured at construction, so create this object on the UI thread for Signaled to be raised
     ''' there.
@@ -36,7 +36,7 @@ Public Class AppCommunication : Implements IDisposable
         Dim blnCreated As Boolean
         ' blnCreated is False when another process already owns this name, which is how a second
         ' launch is detected.
-        m_ewhEvent = New EventWaitHandle(False, EventResetMode.AutoReset, WAIT_HNADLE_NAME, blnCreated, m_ewhsSecurity)
+        m_ewhEvent = New EventWaitHandle(False, EventResetMode.AutoReset, WAIT_HANDLE_NAME, blnCreated, m_ewhsSecurity)
 
         m_blnExists = Not blnCreated
 

@@ -62,28 +62,28 @@ Public Class CsvReader
         ' Header text becomes the column names. A repeated header name makes Columns.Add throw. An
         ' empty stream gives an empty table.
         If IncludeHeaders AndAlso Not m_srReader.EndOfStream Then
-            Dim strLine() As String = ReadLine()
-            For Each strField As String In strLine
+            Dim astrFields() As String = ReadLine()
+            For Each strField As String In astrFields
                 datTable.Columns.Add(strField, GetType(String))
             Next
         End If
 
         While m_srReader.EndOfStream = False
-            Dim strLine() As String = ReadLine()
+            Dim astrFields() As String = ReadLine()
 
             ' ParseCsvLine always returns at least one field, so a blank line becomes a row with
             ' one empty field.
-            If strLine.Length > 0 Then
+            If astrFields.Length > 0 Then
                 ' Extra fields get columns named by their 1-based position. For example, 3 headers
                 ' and a 5-field row add Field4 and Field5. Shorter rows leave their trailing cells
                 ' null.
-                If strLine.Length > datTable.Columns.Count Then
-                    For intLoop As Integer = datTable.Columns.Count To strLine.Length - 1
+                If astrFields.Length > datTable.Columns.Count Then
+                    For intLoop As Integer = datTable.Columns.Count To astrFields.Length - 1
                         datTable.Columns.Add(New System.Data.DataColumn("Field" & CStr(intLoop + 1)))
                     Next
                 End If
 
-                datTable.Rows.Add(strLine)
+                datTable.Rows.Add(astrFields)
             End If
         End While
 

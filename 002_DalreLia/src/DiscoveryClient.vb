@@ -19,7 +19,7 @@ Public Class DiscoveryClient
   '' Constants
   Private Const MAGIC_NUMBER As UInt32 = &H8450C258UI
   Private Const MAX_PACKET_SIZE As Int32 = 1024
-  Private Const REQUEST_UDP_PORT1 As Int32 = 6789   ' UDP port number for search request
+  Private Const REQUEST_UDP_PORT As Int32 = 6789   ' UDP port number for search request
   Private Const RESPONSE_UDP_PORT As Int32 = 6789   ' UDP port number Client will listen to incoming response
 
   '' Globals
@@ -94,13 +94,13 @@ Public Class DiscoveryClient
     If m_blnDisposed Or Not m_blnActive Then Throw New ObjectDisposedException("Cannot send device discovery probe after discovery client has been disposed")
 
     '' Compose the packet
-    Dim drPacket As New DiscoveryRequest(REQUEST_UDP_PORT1, My.Computer.Name, My.Application.Info.Version)
+    Dim drPacket As New DiscoveryRequest(REQUEST_UDP_PORT, My.Computer.Name, My.Application.Info.Version)
 
     '' Encode the packet
     Dim abytPacket() As Byte = drPacket.Compile()
 
     '' Broadcast the packet
-    BroadcastUdpPacket(abytPacket, REQUEST_UDP_PORT1)
+    BroadcastUdpPacket(abytPacket, REQUEST_UDP_PORT)
   End Sub
 
 #End Region

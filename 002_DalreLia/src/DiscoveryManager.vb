@@ -324,7 +324,7 @@ Public Class DiscoveryManager
       dDevice = GetDeviceEntry(e.DiscoveryResponse.DeviceID)
 
       '' Check the data timestamp
-      Dim blnUpdatedRequired As Boolean = e.DiscoveryResponse.ProductDataTimestamp < Database.Database.Settings.LastStockFilesImportTimestamp
+      Dim blnUpdateRequired As Boolean = e.DiscoveryResponse.ProductDataTimestamp < Database.Database.Settings.LastStockFilesImportTimestamp
 
       If dDevice IsNot Nothing Then
         '' Mark that the device is present
@@ -340,8 +340,8 @@ Public Class DiscoveryManager
         End If
 
         '' Mark whether or not the device needs an update
-        If dDevice.UpdateRequired <> blnUpdatedRequired Then
-          dDevice.UpdateRequired = blnUpdatedRequired
+        If dDevice.UpdateRequired <> blnUpdateRequired Then
+          dDevice.UpdateRequired = blnUpdateRequired
           blnDeviceChanged = True
         End If
 
@@ -388,7 +388,7 @@ Public Class DiscoveryManager
         dDevice.DeviceID = e.DiscoveryResponse.DeviceID
         dDevice.Present = True
         dDevice.Available = e.DiscoveryResponse.Available
-        dDevice.UpdateRequired = blnUpdatedRequired
+        dDevice.UpdateRequired = blnUpdateRequired
         dDevice.DeviceType = e.DiscoveryResponse.DeviceType
         dDevice.SyncEndpoint = iepSyncEndpoint
         dDevice.MachineName = e.DiscoveryResponse.MachineName

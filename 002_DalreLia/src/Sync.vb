@@ -380,9 +380,9 @@ Public Class Sync
 
 	End Function
 
-	Private Sub SetStocktakeCompleted(gSTocktakeID As Guid, blnCompleted As Boolean)
+	Private Sub SetStocktakeCompleted(gStocktakeID As Guid, blnCompleted As Boolean)
 
-		Dim stStocktake As Database.StStocktake = Database.Database.GetStocktake(gSTocktakeID)
+		Dim stStocktake As Database.StStocktake = Database.Database.GetStocktake(gStocktakeID)
 
 		' For an unknown ID nothing is changed or saved.
 		If stStocktake IsNot Nothing Then

@@ -254,12 +254,12 @@ Public Class clsSettings
         Dim xrsSerializer As New System.Xml.Serialization.XmlSerializer(GetType(clsSettings))
 
         Try
-            Using strStream As IO.StreamReader = System.IO.File.OpenText(IO.Path.Combine(SettingsPath, SETTINGS_FILE))
-                Return DirectCast(xrsSerializer.Deserialize(strStream), clsSettings)
+            Using srReader As IO.StreamReader = System.IO.File.OpenText(IO.Path.Combine(SettingsPath, SETTINGS_FILE))
+                Return DirectCast(xrsSerializer.Deserialize(srReader), clsSettings)
             End Using
         Catch ex As Exception
-            Using strStream As IO.StreamReader = System.IO.File.OpenText(IO.Path.Combine(SettingsPath, SETTINGS_FILE_BACKUP))
-                Return DirectCast(xrsSerializer.Deserialize(strStream), clsSettings)
+            Using srReader As IO.StreamReader = System.IO.File.OpenText(IO.Path.Combine(SettingsPath, SETTINGS_FILE_BACKUP))
+                Return DirectCast(xrsSerializer.Deserialize(srReader), clsSettings)
             End Using
         End Try
 

@@ -213,8 +213,8 @@ Public Module modMain
 
             If strPattern.Contains("*") Then
                 Dim index As Integer = strPattern.IndexOf("*")
-                Dim strDate As DateTime
-                Dim strLatestDate As DateTime
+                Dim dtDate As DateTime
+                Dim dtLatestDate As DateTime
 
                 For Each path In aryFiles
                     Dim name As String = IO.Path.GetFileName(path)
@@ -224,10 +224,10 @@ Public Module modMain
                                         , "yyyyMMdd" _
                                         , System.Globalization.CultureInfo.InvariantCulture _
                                         , System.Globalization.DateTimeStyles.None _
-                                        , strDate) Then
-                        If DateTime.Compare(strDate, strLatestDate) > 0 Then
+                                        , dtDate) Then
+                        If DateTime.Compare(dtDate, dtLatestDate) > 0 Then
                             strFile = path
-                            strLatestDate = strDate
+                            dtLatestDate = dtDate
                         End If
                     End If
                 Next
@@ -264,7 +264,7 @@ Public Module modMain
                 Dim oBarcodes As RecordBindingList(Of SmBarcode) = LoadBarcodeCsv(strBarcodeFilePath)
 
                 BackgroundTasks.SetStatus("Importing barcodes...", 3, 4)
-                Database.Database.ImportBArcodes(oBarcodes)
+                Database.Database.ImportBarcodes(oBarcodes)
 
                 Using db As New SqlClient.SqlConnection(Settings.ConnectionString)
                     db.Open()
@@ -377,26 +377,26 @@ Public Module modMain
     End Sub
 
     Private Sub StocktakeSync_StatusUpdated(sender As Object, e As StatusUpdatedEventArgs)
-        Dim dblOverallPercent As Single
+        Dim sngOverallPercent As Single
 
         If e.StageMax > 0 Then
-            dblOverallPercent = CSng(e.Stage) / CSng(e.StageMax)
+            sngOverallPercent = CSng(e.Stage) / CSng(e.StageMax)
 
-            Dim dblStageRange As Single = 1.0F / e.StageMax
+            Dim sngStageRange As Single = 1.0F / e.StageMax
             If e.ProgressMax > 0 Then
-                dblOverallPercent += (CSng(e.Progress) / CSng(e.ProgressMax)) * dblStageRange
+                sngOverallPercent += (CSng(e.Progress) / CSng(e.ProgressMax)) * sngStageRange
             End If
         Else
-            dblOverallPercent = 0.0F
+            sngOverallPercent = 0.0F
         End If
 
-        BackgroundTasks.SetStatus(e.StatusText, Math.Min(dblOverallPercent * 10000, 10000), 10000)
+        BackgroundTasks.SetStatus(e.StatusText, Math.Min(sngOverallPercent * 10000, 10000), 10000)
     End Sub
 
     Private Sub m_blBluetooth_ConnectionReceived(sender As Object, e As BluetoothListener.ConnectionReceivedEventArgs) Handles m_blBluetooth.ConnectionReceived
-        Dim intDeviceType As DeviceType = CType(e.Stream.ReadInteger(), Byte)
+        Dim dtDeviceType As DeviceType = CType(e.Stream.ReadInteger(), Byte)
 
-        Using oClient As New SyncClient(e.Stream, intDeviceType)
+        Using oClient As New SyncClient(e.Stream, dtDeviceType)
             oClient.UseDataCompression = Settings.SyncUseCompression
 
             Dim oSyncManager As New Sync(oClient)
@@ -404,12 +404,12 @@ Public Module modMain
             AddHandler oSyncManager.StatusUpdated, AddressOf StocktakeSync_StatusUpdated
 
             With oSyncManager
-                .UseDatabaseDownload = (intDeviceType = DeviceType.StocktakeScanner OrElse intDeviceType = DeviceType.StocktakeScannerV2 OrElse intDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse intDeviceType = DeviceType.ShelfLabelPrinterV2)
-                .SyncStocktake = (intDeviceType = DeviceType.StocktakeScanner OrElse intDeviceType = DeviceType.StocktakeScannerV2 OrElse intDeviceType = DeviceType.CombinedStocktakeShelfLabel)
-                .SyncProducts = (intDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse intDeviceType = DeviceType.ShelfLabelPrinterV2 OrElse intDeviceType = DeviceType.PriceCheckKiosk OrElse intDeviceType = DeviceType.ShelfLabelPrinter)
+                .UseDatabaseDownload = (dtDeviceType = DeviceType.StocktakeScanner OrElse dtDeviceType = DeviceType.StocktakeScannerV2 OrElse dtDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse dtDeviceType = DeviceType.ShelfLabelPrinterV2)
+                .SyncStocktake = (dtDeviceType = DeviceType.StocktakeScanner OrElse dtDeviceType = DeviceType.StocktakeScannerV2 OrElse dtDeviceType = DeviceType.CombinedStocktakeShelfLabel)
+                .SyncProducts = (dtDeviceType = DeviceType.CombinedStocktakeShelfLabel OrElse dtDeviceType = DeviceType.ShelfLabelPrinterV2 OrElse dtDeviceType = DeviceType.PriceCheckKiosk OrElse dtDeviceType = DeviceType.ShelfLabelPrinter)
                 .StocktakeFinalSync = False
 
-                .DeviceType = intDeviceType
+                .DeviceType = dtDeviceType
 
                 .Process()
             End With

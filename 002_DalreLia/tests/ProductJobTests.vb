@@ -347,7 +347,7 @@ Public Class ProductJobTests
             New Database.SmProduct("K1", "Kept", 1D, Nothing, "G", "N", Nothing, Nothing),
             New Database.SmProduct("C1", "Changed now", 2.5D, 2D, "G", "P", #6/1/2024#, "X"),
             New Database.SmProduct("N1", "New", 4D, Nothing, "G", "N", Nothing, Nothing)}))
-        Database.Database.ImportBArcodes(New RecordBindingList(Of Database.SmBarcode)({
+        Database.Database.ImportBarcodes(New RecordBindingList(Of Database.SmBarcode)({
             New Database.SmBarcode("701", "K1"), New Database.SmBarcode("702", "N1"), New Database.SmBarcode("704", "N1")}))
         Assert.Same(spKept, Database.Database.SmProducts(0))
         Assert.Same(spChanged, Database.Database.SmProducts(1))

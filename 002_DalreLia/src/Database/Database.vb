@@ -277,7 +277,7 @@ Namespace Database
             Next
         End Sub
 
-        Public Shared Sub ImportBArcodes(rblNewBarcodes As RecordBindingList(Of SmBarcode))
+        Public Shared Sub ImportBarcodes(rblNewBarcodes As RecordBindingList(Of SmBarcode))
 
             ' Same merge as ImportProducts, keyed on Barcode. Current barcodes must be unique and
             ' not Nothing, and barcodes absent from the import are removed.

@@ -170,7 +170,7 @@ Namespace Database
         ''' The caller owns the connection, which must already be open.
         ''' </summary>
         Public Shared Function Load(ByVal scConnection As SqlConnection) As RecordBindingList(Of Device)
-            Dim smbRecord As Device
+            Dim dDevice As Device
             Dim rblRecords As New RecordBindingList(Of Device)
 
             ' Load everything from the database.
@@ -183,23 +183,23 @@ Namespace Database
                                                   "FROM [Devices]", scConnection)
                 Using srReader As SqlDataReader = scCommand.ExecuteReader
                     While srReader.Read
-                        smbRecord = New Device
+                        dDevice = New Device
 
-                        smbRecord.m_gDeviceID = srReader.GetGuid(0)
+                        dDevice.m_gDeviceID = srReader.GetGuid(0)
                         ' The tinyint is cast to DeviceType without checking that it names a
                         ' defined member.
-                        smbRecord.m_dtDeviceType = CType(srReader.GetByte(1), DeviceType)
+                        dDevice.m_dtDeviceType = CType(srReader.GetByte(1), DeviceType)
                         ' GetString throws on NULL, so DeviceName must hold a value.
-                        smbRecord.m_strDeviceName = srReader.GetString(2)
-                        smbRecord.m_iaSyncHost = New IPAddress(srReader.GetBytes(3))
+                        dDevice.m_strDeviceName = srReader.GetString(2)
+                        dDevice.m_iaSyncHost = New IPAddress(srReader.GetBytes(3))
                         ' CInt accepts whatever numeric type the column holds, but a NULL here
                         ' throws.
-                        smbRecord.m_intSyncPort = CInt(srReader.Item(4))
+                        dDevice.m_intSyncPort = CInt(srReader.Item(4))
 
-                        smbRecord.m_blnIsNew = False
-                        smbRecord.m_blnIsDirty = False
+                        dDevice.m_blnIsNew = False
+                        dDevice.m_blnIsDirty = False
 
-                        rblRecords.Add(smbRecord)
+                        rblRecords.Add(dDevice)
                     End While
 
                     srReader.Close()
@@ -241,8 +241,8 @@ Namespace Database
                     Using scCommand As New SqlCommand("DELETE FROM [Devices] WHERE [DeviceID] = @DeviceID", scConnection, stTransaction)
                         scCommand.Parameters.Add("@DeviceID", SqlDbType.UniqueIdentifier)
 
-                        For Each stRecord As Device In rblRecords.RemovedItems
-                            scCommand.Parameters("@DeviceID").Value = stRecord.m_gDeviceID
+                        For Each dDevice As Device In rblRecords.RemovedItems
+                            scCommand.Parameters("@DeviceID").Value = dDevice.m_gDeviceID
                             scCommand.ExecuteNonQuery()
                         Next
                     End Using
@@ -277,25 +277,25 @@ Namespace Database
                         ' New records are inserted whatever their dirty flag, and loaded records
                         ' are updated only when dirty. The UPDATE matches on DeviceID, so DeviceID
                         ' acts as the key and is not itself rewritten.
-                        For Each smbRecord As Device In rblRecords
-                            If smbRecord.m_blnIsNew Then
-                                scCommandInsert.Parameters("@DeviceID").Value = smbRecord.m_gDeviceID
+                        For Each dDevice As Device In rblRecords
+                            If dDevice.m_blnIsNew Then
+                                scCommandInsert.Parameters("@DeviceID").Value = dDevice.m_gDeviceID
                                 ' DeviceType goes out as its byte value, matching the TinyInt
                                 ' parameter and the GetByte read in Load.
-                                scCommandInsert.Parameters("@DeviceType").Value = CByte(smbRecord.m_dtDeviceType)
-                                scCommandInsert.Parameters("@DeviceName").Value = smbRecord.m_strDeviceName
+                                scCommandInsert.Parameters("@DeviceType").Value = CByte(dDevice.m_dtDeviceType)
+                                scCommandInsert.Parameters("@DeviceName").Value = dDevice.m_strDeviceName
                                 ' SyncHost must not be Nothing when a new or dirty record is
                                 ' saved, because GetAddressBytes is called on it.
-                                scCommandInsert.Parameters("@SyncHost").Value = smbRecord.m_iaSyncHost.GetAddressBytes
-                                scCommandInsert.Parameters("@SyncPort").Value = smbRecord.m_intSyncPort
+                                scCommandInsert.Parameters("@SyncHost").Value = dDevice.m_iaSyncHost.GetAddressBytes
+                                scCommandInsert.Parameters("@SyncPort").Value = dDevice.m_intSyncPort
 
                                 scCommandInsert.ExecuteNonQuery()
-                            ElseIf smbRecord.m_blnIsDirty Then
-                                scCommandUpdate.Parameters("@DeviceID").Value = smbRecord.m_gDeviceID
-                                scCommandUpdate.Parameters("@DeviceType").Value = CByte(smbRecord.m_dtDeviceType)
-                                scCommandUpdate.Parameters("@DeviceName").Value = smbRecord.m_strDeviceName
-                                scCommandUpdate.Parameters("@SyncHost").Value = smbRecord.m_iaSyncHost.GetAddressBytes
-                                scCommandUpdate.Parameters("@SyncPort").Value = smbRecord.m_intSyncPort
+                            ElseIf dDevice.m_blnIsDirty Then
+                                scCommandUpdate.Parameters("@DeviceID").Value = dDevice.m_gDeviceID
+                                scCommandUpdate.Parameters("@DeviceType").Value = CByte(dDevice.m_dtDeviceType)
+                                scCommandUpdate.Parameters("@DeviceName").Value = dDevice.m_strDeviceName
+                                scCommandUpdate.Parameters("@SyncHost").Value = dDevice.m_iaSyncHost.GetAddressBytes
+                                scCommandUpdate.Parameters("@SyncPort").Value = dDevice.m_intSyncPort
 
                                 scCommandUpdate.ExecuteNonQuery()
                             End If
@@ -309,9 +309,9 @@ Namespace Database
                 stTransaction.Commit()
 
                 rblRecords.RemovedItems.Clear()
-                For Each smbRecord As Device In rblRecords
-                    smbRecord.m_blnIsNew = False
-                    smbRecord.m_blnIsDirty = False
+                For Each dDevice As Device In rblRecords
+                    dDevice.m_blnIsNew = False
+                    dDevice.m_blnIsDirty = False
                 Next
             Finally
                 stTransaction.Dispose()

@@ -31,13 +31,13 @@ Public Class SettingsStore
 
         ' Upsert: update first, and insert only when no row was updated. Keys are limited to 30
         ' characters and values to 100.
-        Using scCommand01 As New SqlCommand("UPDATE [Settings] SET [Value] = @Value WHERE [Key] = @Key", scConnection)
-            scCommand01.Parameters.Add("@Key", SqlDbType.VarChar, 30)
-            scCommand01.Parameters.Add("@Value", SqlDbType.VarChar, 100)
+        Using scCommandUpdate As New SqlCommand("UPDATE [Settings] SET [Value] = @Value WHERE [Key] = @Key", scConnection)
+            scCommandUpdate.Parameters.Add("@Key", SqlDbType.VarChar, 30)
+            scCommandUpdate.Parameters.Add("@Value", SqlDbType.VarChar, 100)
 
-            Using scCommand02 As New SqlCommand("INSERT INTO [Settings] ([Key], [Value]) VALUES (@Key, @Value)", scConnection)
-                scCommand02.Parameters.Add("@Key", SqlDbType.VarChar, 30)
-                scCommand02.Parameters.Add("@Value", SqlDbType.VarChar, 100)
+            Using scCommandInsert As New SqlCommand("INSERT INTO [Settings] ([Key], [Value]) VALUES (@Key, @Value)", scConnection)
+                scCommandInsert.Parameters.Add("@Key", SqlDbType.VarChar, 30)
+                scCommandInsert.Parameters.Add("@Value", SqlDbType.VarChar, 100)
 
                 ' Adding a public property adds a setting automatically. Its type must be handled
                 ' by SerializeValue and ParseValue.
@@ -47,13 +47,13 @@ Public Class SettingsStore
                     Try
                         strValue = SerializeValue(pProperty, pProperty.GetValue(Me))
 
-                        scCommand01.Parameters("@Key").Value = pProperty.Name
-                        scCommand01.Parameters("@Value").Value = strValue
+                        scCommandUpdate.Parameters("@Key").Value = pProperty.Name
+                        scCommandUpdate.Parameters("@Value").Value = strValue
 
-                        If scCommand01.ExecuteNonQuery() = 0 Then
-                            scCommand02.Parameters("@Key").Value = pProperty.Name
-                            scCommand02.Parameters("@Value").Value = strValue
-                            scCommand02.ExecuteNonQuery()
+                        If scCommandUpdate.ExecuteNonQuery() = 0 Then
+                            scCommandInsert.Parameters("@Key").Value = pProperty.Name
+                            scCommandInsert.Parameters("@Value").Value = strValue
+                            scCommandInsert.ExecuteNonQuery()
                         End If
                     Catch ex As Exception
                         Debugger.Break()

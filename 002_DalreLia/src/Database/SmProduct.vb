@@ -228,12 +228,12 @@ Namespace Database
         ''' </summary>
         Public Shared Function Load(scConnection As SqlConnection) As RecordBindingList(Of SmProduct)
             Dim rblRecords As New RecordBindingList(Of SmProduct)
-            Dim scCommand01 As New SqlCommand("SELECT [ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags] FROM [smProducts]", scConnection)
+            Dim scCommand As New SqlCommand("SELECT [ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags] FROM [smProducts]", scConnection)
             Dim sdrReader As SqlDataReader
             Dim pRecord As SmProduct
 
-            Using scCommand01
-                sdrReader = scCommand01.ExecuteReader
+            Using scCommand
+                sdrReader = scCommand.ExecuteReader
 
                 Using sdrReader
                     While sdrReader.Read
@@ -268,12 +268,12 @@ Namespace Database
         ''' Opens its own connection. All writes happen inside one transaction in the overload.
         ''' </summary>
         Public Shared Sub Save(rblRecords As RecordBindingList(Of SmProduct))
-            Using scConnector As New SqlConnection(Settings.ConnectionString)
-                scConnector.Open()
+            Using scConnection As New SqlConnection(Settings.ConnectionString)
+                scConnection.Open()
 
-                Save(rblRecords, scConnector)
+                Save(rblRecords, scConnection)
 
-                scConnector.Close()
+                scConnection.Close()
             End Using
         End Sub
 
@@ -286,65 +286,65 @@ Namespace Database
                 ' Deletes run before inserts, so a code that was removed and then re-added is
                 ' deleted first and inserted fresh.
                 If rblRecords.RemovedItems.Count > 0 Then
-                    Using scCommand01 As New SqlCommand("DELETE FROM [smProducts] WHERE [ProductCode] = @ProductCode", scConnection, stTransaction)
-                        scCommand01.Parameters.Add("@ProductCode", SqlDbType.VarChar, 50)
+                    Using scCommand As New SqlCommand("DELETE FROM [smProducts] WHERE [ProductCode] = @ProductCode", scConnection, stTransaction)
+                        scCommand.Parameters.Add("@ProductCode", SqlDbType.VarChar, 50)
 
                         For Each pProduct In rblRecords.RemovedItems
-                            scCommand01.Parameters("@ProductCode").Value = pProduct.m_strProductCode
-                            scCommand01.ExecuteNonQuery()
+                            scCommand.Parameters("@ProductCode").Value = pProduct.m_strProductCode
+                            scCommand.ExecuteNonQuery()
                         Next
                     End Using
                 End If
 
-                Using scCommand01 As New SqlCommand("INSERT INTO [smProducts] ([ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags]) VALUES (@ProductCode, @Description, @Price, @Condition, @PriceFlag, @CurrentPrice, @PromoEndDate, @InfoFlags)", scConnection, stTransaction)
+                Using scCommandInsert As New SqlCommand("INSERT INTO [smProducts] ([ProductCode], [Description], [Price], [Condition], [PriceFlag], [CurrentPrice], [PromoEndDate], [InfoFlags]) VALUES (@ProductCode, @Description, @Price, @Condition, @PriceFlag, @CurrentPrice, @PromoEndDate, @InfoFlags)", scConnection, stTransaction)
                     ' SqlClient cuts input strings to the parameter size, so codes over 6
                     ' characters and descriptions over 30 are shortened, not rejected.
-                    scCommand01.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
-                    scCommand01.Parameters.Add("@Description", SqlDbType.NVarChar, 30)
-                    scCommand01.Parameters.Add("@Price", SqlDbType.Decimal)
-                    scCommand01.Parameters.Add("@Condition", SqlDbType.Char, 1)
-                    scCommand01.Parameters.Add("@PriceFlag", SqlDbType.Char, 1)
-                    scCommand01.Parameters.Add("@CurrentPrice", SqlDbType.Decimal)
-                    scCommand01.Parameters.Add("@PromoEndDate", SqlDbType.DateTime)
-                    scCommand01.Parameters.Add("@InfoFlags", SqlDbType.NVarChar, 20)
+                    scCommandInsert.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
+                    scCommandInsert.Parameters.Add("@Description", SqlDbType.NVarChar, 30)
+                    scCommandInsert.Parameters.Add("@Price", SqlDbType.Decimal)
+                    scCommandInsert.Parameters.Add("@Condition", SqlDbType.Char, 1)
+                    scCommandInsert.Parameters.Add("@PriceFlag", SqlDbType.Char, 1)
+                    scCommandInsert.Parameters.Add("@CurrentPrice", SqlDbType.Decimal)
+                    scCommandInsert.Parameters.Add("@PromoEndDate", SqlDbType.DateTime)
+                    scCommandInsert.Parameters.Add("@InfoFlags", SqlDbType.NVarChar, 20)
 
-                    Using scCommand02 As New SqlCommand("UPDATE [smProducts] SET [Description] = @Description, [Price] = @Price, [Condition] = @Condition, [PriceFlag] = @PriceFlag, [CurrentPrice] = @CurrentPrice, [PromoEndDate] = @PromoEndDate, [InfoFlags] = @InfoFlags WHERE [ProductCode] = @ProductCode", scConnection, stTransaction)
-                        scCommand02.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
-                        scCommand02.Parameters.Add("@Description", SqlDbType.NVarChar, 30)
-                        scCommand02.Parameters.Add("@Price", SqlDbType.Decimal)
-                        scCommand02.Parameters.Add("@Condition", SqlDbType.Char, 1)
-                        scCommand02.Parameters.Add("@PriceFlag", SqlDbType.Char, 1)
-                        scCommand02.Parameters.Add("@CurrentPrice", SqlDbType.Decimal)
-                        scCommand02.Parameters.Add("@PromoEndDate", SqlDbType.DateTime)
-                        scCommand02.Parameters.Add("@InfoFlags", SqlDbType.NVarChar, 20)
+                    Using scCommandUpdate As New SqlCommand("UPDATE [smProducts] SET [Description] = @Description, [Price] = @Price, [Condition] = @Condition, [PriceFlag] = @PriceFlag, [CurrentPrice] = @CurrentPrice, [PromoEndDate] = @PromoEndDate, [InfoFlags] = @InfoFlags WHERE [ProductCode] = @ProductCode", scConnection, stTransaction)
+                        scCommandUpdate.Parameters.Add("@ProductCode", SqlDbType.VarChar, 6)
+                        scCommandUpdate.Parameters.Add("@Description", SqlDbType.NVarChar, 30)
+                        scCommandUpdate.Parameters.Add("@Price", SqlDbType.Decimal)
+                        scCommandUpdate.Parameters.Add("@Condition", SqlDbType.Char, 1)
+                        scCommandUpdate.Parameters.Add("@PriceFlag", SqlDbType.Char, 1)
+                        scCommandUpdate.Parameters.Add("@CurrentPrice", SqlDbType.Decimal)
+                        scCommandUpdate.Parameters.Add("@PromoEndDate", SqlDbType.DateTime)
+                        scCommandUpdate.Parameters.Add("@InfoFlags", SqlDbType.NVarChar, 20)
 
                         ' New rows are inserted even when not dirty. Existing rows that are not
                         ' dirty are skipped.
                         For Each pProduct In rblRecords
                             If pProduct.m_blnIsNew Then
-                                scCommand01.Parameters("@ProductCode").Value = pProduct.m_strProductCode
-                                scCommand01.Parameters("@Description").Value = pProduct.m_strDescription
-                                scCommand01.Parameters("@Price").Value = pProduct.m_decStandardPrice
+                                scCommandInsert.Parameters("@ProductCode").Value = pProduct.m_strProductCode
+                                scCommandInsert.Parameters("@Description").Value = pProduct.m_strDescription
+                                scCommandInsert.Parameters("@Price").Value = pProduct.m_decStandardPrice
                                 ' An empty Condition or PriceFlag is stored as NULL, which Load
                                 ' reads back as String.Empty.
-                                scCommand01.Parameters("@Condition").Value = If(Not String.IsNullOrEmpty(pProduct.m_strCondition), CObj(pProduct.m_strCondition), DBNull.Value)
-                                scCommand01.Parameters("@PriceFlag").Value = If(Not String.IsNullOrEmpty(pProduct.m_strPriceFlag), CObj(pProduct.m_strPriceFlag), DBNull.Value)
-                                scCommand01.Parameters("@CurrentPrice").Value = If(pProduct.m_decCurrentPrice.HasValue, CObj(pProduct.m_decCurrentPrice.Value), DBNull.Value)
-                                scCommand01.Parameters("@PromoEndDate").Value = If(pProduct.m_dtPromoEndDate.HasValue, CObj(pProduct.m_dtPromoEndDate.Value), DBNull.Value)
+                                scCommandInsert.Parameters("@Condition").Value = If(Not String.IsNullOrEmpty(pProduct.m_strCondition), CObj(pProduct.m_strCondition), DBNull.Value)
+                                scCommandInsert.Parameters("@PriceFlag").Value = If(Not String.IsNullOrEmpty(pProduct.m_strPriceFlag), CObj(pProduct.m_strPriceFlag), DBNull.Value)
+                                scCommandInsert.Parameters("@CurrentPrice").Value = If(pProduct.m_decCurrentPrice.HasValue, CObj(pProduct.m_decCurrentPrice.Value), DBNull.Value)
+                                scCommandInsert.Parameters("@PromoEndDate").Value = If(pProduct.m_dtPromoEndDate.HasValue, CObj(pProduct.m_dtPromoEndDate.Value), DBNull.Value)
                                 ' Only Nothing becomes NULL. An empty InfoFlags string is stored
                                 ' as an empty string and loads back as one.
-                                scCommand01.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
-                                scCommand01.ExecuteNonQuery()
+                                scCommandInsert.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
+                                scCommandInsert.ExecuteNonQuery()
                             ElseIf pProduct.m_blnIsDirty Then
-                                scCommand02.Parameters("@ProductCode").Value = pProduct.m_strProductCode
-                                scCommand02.Parameters("@Description").Value = pProduct.m_strDescription
-                                scCommand02.Parameters("@Price").Value = pProduct.m_decStandardPrice
-                                scCommand02.Parameters("@Condition").Value = If(Not String.IsNullOrEmpty(pProduct.m_strCondition), CObj(pProduct.m_strCondition), DBNull.Value)
-                                scCommand02.Parameters("@PriceFlag").Value = If(Not String.IsNullOrEmpty(pProduct.m_strPriceFlag), CObj(pProduct.m_strPriceFlag), DBNull.Value)
-                                scCommand02.Parameters("@CurrentPrice").Value = If(pProduct.m_decCurrentPrice.HasValue, CObj(pProduct.m_decCurrentPrice.Value), DBNull.Value)
-                                scCommand02.Parameters("@PromoEndDate").Value = If(pProduct.m_dtPromoEndDate.HasValue, CObj(pProduct.m_dtPromoEndDate.Value), DBNull.Value)
-                                scCommand02.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
-                                scCommand02.ExecuteNonQuery()
+                                scCommandUpdate.Parameters("@ProductCode").Value = pProduct.m_strProductCode
+                                scCommandUpdate.Parameters("@Description").Value = pProduct.m_strDescription
+                                scCommandUpdate.Parameters("@Price").Value = pProduct.m_decStandardPrice
+                                scCommandUpdate.Parameters("@Condition").Value = If(Not String.IsNullOrEmpty(pProduct.m_strCondition), CObj(pProduct.m_strCondition), DBNull.Value)
+                                scCommandUpdate.Parameters("@PriceFlag").Value = If(Not String.IsNullOrEmpty(pProduct.m_strPriceFlag), CObj(pProduct.m_strPriceFlag), DBNull.Value)
+                                scCommandUpdate.Parameters("@CurrentPrice").Value = If(pProduct.m_decCurrentPrice.HasValue, CObj(pProduct.m_decCurrentPrice.Value), DBNull.Value)
+                                scCommandUpdate.Parameters("@PromoEndDate").Value = If(pProduct.m_dtPromoEndDate.HasValue, CObj(pProduct.m_dtPromoEndDate.Value), DBNull.Value)
+                                scCommandUpdate.Parameters("@InfoFlags").Value = If(CObj(pProduct.m_strInfoFlags), DBNull.Value)
+                                scCommandUpdate.ExecuteNonQuery()
                             End If
                         Next
                     End Using

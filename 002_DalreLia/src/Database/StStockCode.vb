@@ -131,11 +131,11 @@ Namespace Database
         ''' Goes through the property setters, so only fields that differ mark this record dirty and
         ''' raise PropertyChanged. IsNew is not copied.
         ''' </summary>
-        Public Sub CopyFrom(scStockcode As StStockCode)
+        Public Sub CopyFrom(scStockCode As StStockCode)
 
             CodeID = scStockCode.m_intCodeID
-            ItemID = scStockcode.m_intItemID
-            Code = scStockcode.m_strCode
+            ItemID = scStockCode.m_intItemID
+            Code = scStockCode.m_strCode
 
         End Sub
 

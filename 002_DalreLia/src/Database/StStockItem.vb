@@ -327,10 +327,10 @@ Namespace Database
                         scCommand.Parameters.Add("@ItemID", SqlDbType.Int)
 
                         ' Loop through Removed Items
-                        For Each intStockItem As StStockItem In rblRecords.RemovedItems
+                        For Each siStockItem As StStockItem In rblRecords.RemovedItems
 
                             ' Define Parameters
-                            scCommand.Parameters("@ItemID").Value = intStockItem.m_intItemID
+                            scCommand.Parameters("@ItemID").Value = siStockItem.m_intItemID
 
                             ' Execute Command
                             scCommand.ExecuteNonQuery()
