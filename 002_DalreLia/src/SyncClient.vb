@@ -129,13 +129,13 @@ Public Class SyncClient
     Select Case m_dtDeviceType
      Case DeviceType.StocktakeScanner
       ' Stop the device scanner
-      m_nsStream.WriteByte(&HD)
+      m_nsStream.WriteByte(SyncCommand.StocktakeExitSyncStocktake)
       CheckResponse(SyncCommand.StocktakeExitSyncStocktake)
 
      Case DeviceType.ShelfLabelPrinter, DeviceType.ShelfLabelPrinterV2,
       DeviceType.StocktakeScannerV2, DeviceType.CombinedStocktakeShelfLabel
       ' Stop the stock manager
-      m_nsStream.WriteByte(&HFF)
+      m_nsStream.WriteByte(SyncCommand.ExitSync)
       CheckResponse(SyncCommand.ExitSync)
 
      Case Else
@@ -182,7 +182,7 @@ Public Class SyncClient
   CheckState()
 
   ' Send the ping command to the device
-  m_nsStream.WriteByte(&H0)
+  m_nsStream.WriteByte(SyncCommand.Ping)
   CheckResponse(SyncCommand.Ping)
  End Sub
 
@@ -193,7 +193,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload products command to the stock manager
-    m_nsStream.WriteByte(&H1)
+    m_nsStream.WriteByte(SyncCommand.StockManagerPrepareUploadProducts)
     CheckResponse(SyncCommand.StockManagerPrepareUploadProducts)
 
    Case DeviceType.CombinedStocktakeShelfLabel
@@ -201,7 +201,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload products command to the stock manager
-    m_nsStream.WriteByte(&HE)
+    m_nsStream.WriteByte(SyncCommand.CombinedPrepareUploadProducts)
     CheckResponse(SyncCommand.CombinedPrepareUploadProducts)
 
    Case Else
@@ -233,7 +233,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the batch message
-    m_nsStream.WriteByte(&H2)
+    m_nsStream.WriteByte(SyncCommand.StockManagerBatchUploadProducts)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -254,7 +254,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the batch message
-    m_nsStream.WriteByte(&HF)
+    m_nsStream.WriteByte(SyncCommand.CombinedBatchUploadProducts)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -281,7 +281,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload barcodes command to the stock manager
-    m_nsStream.WriteByte(&H3)
+    m_nsStream.WriteByte(SyncCommand.StockManagerPrepareUploadBarcodes)
     CheckResponse(SyncCommand.StockManagerPrepareUploadBarcodes)
 
    Case DeviceType.CombinedStocktakeShelfLabel
@@ -289,7 +289,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload barcodes command to the stock manager
-    m_nsStream.WriteByte(&H10)
+    m_nsStream.WriteByte(SyncCommand.CombinedPrepareUploadBarcodes)
     CheckResponse(SyncCommand.CombinedPrepareUploadBarcodes)
 
    Case Else
@@ -321,7 +321,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the batch message
-    m_nsStream.WriteByte(&H4)
+    m_nsStream.WriteByte(SyncCommand.StockManagerBatchUploadBarcodes)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -342,7 +342,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the batch message
-    m_nsStream.WriteByte(&H11)
+    m_nsStream.WriteByte(SyncCommand.CombinedBatchUploadBarcodes)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -370,7 +370,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the download configuration command to the stock manager
-    m_nsStream.WriteByte(&H5)
+    m_nsStream.WriteByte(SyncCommand.StockManagerDownloadConfiguration)
 
     ' Get the serialized settings
     strSettings = m_nsStream.ReadString
@@ -383,7 +383,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the download configuration command to the stock manager
-    m_nsStream.WriteByte(&H12)
+    m_nsStream.WriteByte(SyncCommand.CombinedDownloadConfiguration)
 
     ' Get the serialized settings
     strSettings = m_nsStream.ReadString
@@ -404,7 +404,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the upload configuration command to the stock manager
-    m_nsStream.WriteByte(&H6)
+    m_nsStream.WriteByte(SyncCommand.StockManagerUploadConfiguration)
 
     ' Send the serialized settings
     m_nsStream.WriteString(strSettings)
@@ -417,7 +417,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the upload configuration command to the stock manager
-    m_nsStream.WriteByte(&H13)
+    m_nsStream.WriteByte(SyncCommand.CombinedUploadConfiguration)
 
     ' Send the serialized settings
     m_nsStream.WriteString(strSettings)
@@ -438,7 +438,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the get product data timestamp command to the stock manager
-    m_nsStream.WriteByte(&H7)
+    m_nsStream.WriteByte(SyncCommand.StockManagerGetProductDataTimestamp)
 
     ' Get the product data timestamp
     dtProductDataTimestamp = m_nsStream.ReadDateTime
@@ -451,7 +451,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the get product data timestamp command to the stock manager
-    m_nsStream.WriteByte(&H14)
+    m_nsStream.WriteByte(SyncCommand.CombinedGetProductDataTimestamp)
 
     ' Get the product data timestamp
     dtProductDataTimestamp = m_nsStream.ReadDateTime
@@ -472,7 +472,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the set product data timestamp command to the stock manager
-    m_nsStream.WriteByte(&H8)
+    m_nsStream.WriteByte(SyncCommand.StockManagerSetProductDataTimestamp)
 
     ' Write the product data timestamp
     m_nsStream.WriteDateTime(dtProductDataTimestamp)
@@ -485,7 +485,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the set product data timestamp command to the stock manager
-    m_nsStream.WriteByte(&H15)
+    m_nsStream.WriteByte(SyncCommand.CombinedSetProductDataTimestamp)
 
     ' Write the product data timestamp
     m_nsStream.WriteDateTime(dtProductDataTimestamp)
@@ -507,7 +507,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the kill application command to the device
-    m_nsStream.WriteByte(&HFE)
+    m_nsStream.WriteByte(SyncCommand.KillApplication)
     CheckResponse(SyncCommand.KillApplication)
 
    Case Else
@@ -523,26 +523,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the get stocktake ID command to the stocktake scanner
-    m_nsStream.WriteByte(&H1)
+    m_nsStream.WriteByte(SyncCommand.StocktakeGetStocktakeID)
 
     ' Get the stocktake ID from the stream
     gStocktakeID = m_nsStream.ReadGUID
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerPrepareUploadProducts)
+    CheckResponse(SyncCommand.StocktakeGetStocktakeID)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the get stocktake ID command to the stocktake scanner
-    m_nsStream.WriteByte(&H1)
+    m_nsStream.WriteByte(SyncCommand.CombinedGetStocktakeID)
 
     ' Get the stocktake ID from the stream
     gStocktakeID = m_nsStream.ReadGUID
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerPrepareUploadProducts)
+    CheckResponse(SyncCommand.CombinedGetStocktakeID)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -557,26 +557,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the set stocktake ID command to the stocktake scanner
-    m_nsStream.WriteByte(&H2)
+    m_nsStream.WriteByte(SyncCommand.StocktakeSetStocktakeID)
 
     ' Write the stocktake ID to the stream
     m_nsStream.WriteGUID(gStocktakeID)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerBatchUploadProducts)
+    CheckResponse(SyncCommand.StocktakeSetStocktakeID)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the set stocktake ID command to the stocktake scanner
-    m_nsStream.WriteByte(&H2)
+    m_nsStream.WriteByte(SyncCommand.CombinedSetStocktakeID)
 
     ' Write the stocktake ID to the stream
     m_nsStream.WriteGUID(gStocktakeID)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerBatchUploadProducts)
+    CheckResponse(SyncCommand.CombinedSetStocktakeID)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -593,26 +593,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload stock items command to the stocktake scanner
-    m_nsStream.WriteByte(&H3)
+    m_nsStream.WriteByte(SyncCommand.StocktakePrepareUploadStockItems)
 
     ' Load the number of items that will be uploaded into the stream
     m_nsStream.WriteInteger(intNumStockItems)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerPrepareUploadBarcodes)
+    CheckResponse(SyncCommand.StocktakePrepareUploadStockItems)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the prepare upload stock items command to the stocktake scanner
-    m_nsStream.WriteByte(&H3)
+    m_nsStream.WriteByte(SyncCommand.CombinedPrepareUploadStockItems)
 
     ' Load the number of items that will be uploaded into the stream
     m_nsStream.WriteInteger(intNumStockItems)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerPrepareUploadBarcodes)
+    CheckResponse(SyncCommand.CombinedPrepareUploadStockItems)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -646,7 +646,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the upload stock items command to the stocktake scanner
-    m_nsStream.WriteByte(&H4)
+    m_nsStream.WriteByte(SyncCommand.StocktakeUploadStockItems)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -660,14 +660,14 @@ Public Class SyncClient
     m_nsStream.WriteBytes(abytUploadData)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerBatchUploadBarcodes)
+    CheckResponse(SyncCommand.StocktakeUploadStockItems)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the upload stock items command to the stocktake scanner
-    m_nsStream.WriteByte(&H4)
+    m_nsStream.WriteByte(SyncCommand.CombinedUploadStockItems)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -681,7 +681,7 @@ Public Class SyncClient
     m_nsStream.WriteBytes(abytUploadData)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerBatchUploadBarcodes)
+    CheckResponse(SyncCommand.CombinedUploadStockItems)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -694,26 +694,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the prepare upload stock codes command to the stocktake scanner
-    m_nsStream.WriteByte(&H5)
+    m_nsStream.WriteByte(SyncCommand.StocktakePrepareUploadStockCodes)
 
     ' Load the number of items that will be uploaded into the stream
     m_nsStream.WriteInteger(intNumStockCodes)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerDownloadConfiguration)
+    CheckResponse(SyncCommand.StocktakePrepareUploadStockCodes)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the prepare upload stock codes command to the stocktake scanner
-    m_nsStream.WriteByte(&H5)
+    m_nsStream.WriteByte(SyncCommand.CombinedPrepareUploadStockCodes)
 
     ' Load the number of items that will be uploaded into the stream
     m_nsStream.WriteInteger(intNumStockCodes)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerDownloadConfiguration)
+    CheckResponse(SyncCommand.CombinedPrepareUploadStockCodes)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -744,7 +744,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the upload stock codes command to the stocktake scanner
-    m_nsStream.WriteByte(&H6)
+    m_nsStream.WriteByte(SyncCommand.StocktakeUploadStockCodes)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -758,14 +758,14 @@ Public Class SyncClient
     m_nsStream.WriteBytes(abytUploadData)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerUploadConfiguration)
+    CheckResponse(SyncCommand.StocktakeUploadStockCodes)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the upload stock codes command to the stocktake scanner
-    m_nsStream.WriteByte(&H6)
+    m_nsStream.WriteByte(SyncCommand.CombinedUploadStockCodes)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -779,7 +779,7 @@ Public Class SyncClient
     m_nsStream.WriteBytes(abytUploadData)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerUploadConfiguration)
+    CheckResponse(SyncCommand.CombinedUploadStockCodes)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -793,26 +793,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the get stock scan count command to the stocktake scanner
-    m_nsStream.WriteByte(&H7)
+    m_nsStream.WriteByte(SyncCommand.StocktakeGetStockScanCount)
 
     ' Read the number of scan items that the stocktake scanner is holding
     intStockScanCount = m_nsStream.ReadInteger
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerGetProductDataTimestamp)
+    CheckResponse(SyncCommand.StocktakeGetStockScanCount)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the get stock scan count command to the stocktake scanner
-    m_nsStream.WriteByte(&H7)
+    m_nsStream.WriteByte(SyncCommand.CombinedGetStockScanCount)
 
     ' Read the number of scan items that the stocktake scanner is holding
     intStockScanCount = m_nsStream.ReadInteger
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerGetProductDataTimestamp)
+    CheckResponse(SyncCommand.CombinedGetStockScanCount)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -833,26 +833,26 @@ Public Class SyncClient
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&H8)
+    m_nsStream.WriteByte(SyncCommand.StocktakePrepareDownloadStockLevels)
 
     ' Read the number of stock levels that will be downloaded
     intNumStockLevels = m_nsStream.ReadInteger
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerSetProductDataTimestamp)
+    CheckResponse(SyncCommand.StocktakePrepareDownloadStockLevels)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&H8)
+    m_nsStream.WriteByte(SyncCommand.CombinedPrepareDownloadStockLevels)
 
     ' Read the number of stock levels that will be downloaded
     intNumStockLevels = m_nsStream.ReadInteger
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerSetProductDataTimestamp)
+    CheckResponse(SyncCommand.CombinedPrepareDownloadStockLevels)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -871,7 +871,7 @@ Public Class SyncClient
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&H9)
+    m_nsStream.WriteByte(SyncCommand.StocktakeDownloadStockLevels)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -888,14 +888,14 @@ Public Class SyncClient
     abytBuffer = m_nsStream.ReadBytes(intNumBytes)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerDownloadDatabase)
+    CheckResponse(SyncCommand.StocktakeDownloadStockLevels)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&H9)
+    m_nsStream.WriteByte(SyncCommand.CombinedDownloadStockLevels)
 
     m_nsStream.WriteBoolean(UseDataCompression)
 
@@ -912,7 +912,7 @@ Public Class SyncClient
     abytBuffer = m_nsStream.ReadBytes(intNumBytes)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerDownloadDatabase)
+    CheckResponse(SyncCommand.CombinedDownloadStockLevels)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -942,20 +942,20 @@ Public Class SyncClient
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&HA)
+    m_nsStream.WriteByte(SyncCommand.StocktakeClearStockLevels)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerUploadDatabase)
+    CheckResponse(SyncCommand.StocktakeClearStockLevels)
 
    Case DeviceType.CombinedStocktakeShelfLabel
     ' Check to make sure the client state
     CheckState()
 
     ' Send the command to the stocktake scanner
-    m_nsStream.WriteByte(&HA)
+    m_nsStream.WriteByte(SyncCommand.CombinedClearStockLevels)
 
     ' Check the response from the server
-    CheckResponse(SyncCommand.StockManagerUploadDatabase)
+    CheckResponse(SyncCommand.CombinedClearStockLevels)
 
    Case Else
     Throw New Exception("Device does not support this call.")
@@ -979,13 +979,13 @@ Public Class SyncClient
   ' Send the command to the device
   Select Case m_dtDeviceType
    Case DeviceType.StocktakeScanner, DeviceType.StocktakeScannerV2
-    m_nsStream.WriteByte(&HB)
+    m_nsStream.WriteByte(SyncCommand.StocktakeDownloadDatabase)
 
    Case DeviceType.ShelfLabelPrinterV2
-    m_nsStream.WriteByte(&H9)
+    m_nsStream.WriteByte(SyncCommand.StockManagerDownloadDatabase)
 
    Case DeviceType.CombinedStocktakeShelfLabel
-    m_nsStream.WriteByte(&HB)
+    m_nsStream.WriteByte(SyncCommand.CombinedDownloadDatabase)
   End Select
 
   m_nsStream.WriteBoolean(UseDataCompression)
@@ -1033,7 +1033,7 @@ Public Class SyncClient
     CheckResponse(SyncCommand.StockManagerDownloadDatabase)
 
    Case DeviceType.CombinedStocktakeShelfLabel
-    CheckResponse(SyncCommand.StocktakeDownloadDatabase)
+    CheckResponse(SyncCommand.CombinedDownloadDatabase)
   End Select
 
   Return abytDatabase
@@ -1052,13 +1052,13 @@ Public Class SyncClient
   ' Send the command to the device
   Select Case m_dtDeviceType
    Case DeviceType.StocktakeScanner, DeviceType.StocktakeScannerV2
-    m_nsStream.WriteByte(&HC)
+    m_nsStream.WriteByte(SyncCommand.StocktakeUploadDatabase)
 
    Case DeviceType.ShelfLabelPrinterV2
-    m_nsStream.WriteByte(&HA)
+    m_nsStream.WriteByte(SyncCommand.StockManagerUploadDatabase)
 
    Case DeviceType.CombinedStocktakeShelfLabel
-    m_nsStream.WriteByte(&HC)
+    m_nsStream.WriteByte(SyncCommand.CombinedUploadDatabase)
   End Select
 
   If UseDataCompression Then
@@ -1104,7 +1104,7 @@ Public Class SyncClient
     CheckResponse(SyncCommand.StockManagerUploadDatabase)
 
    Case DeviceType.CombinedStocktakeShelfLabel
-    CheckResponse(SyncCommand.StocktakeUploadDatabase)
+    CheckResponse(SyncCommand.CombinedUploadDatabase)
   End Select
  End Sub
 #End Region
