@@ -171,7 +171,7 @@ Public Class BarcodeCODE128
         ' 171 rows. CByte throws OverflowException if the quotient is above 255.
         Dim byScale As Byte = CByte(Math.Floor(intAvailableHeight / abytSourceBars.Length))
         Dim intNewHeight As Integer = abytSourceBars.Length * byScale
-        Dim abytTargetBars(intWidth * intNewHeight) As SKColor
+        Dim ascTargetBars(intWidth * intNewHeight) As SKColor
 
         ' After reversing, the start symbol lands in the bottom rows and the stop symbol in the
         ' top rows.
@@ -185,12 +185,12 @@ Public Class BarcodeCODE128
             For intMiddle = 0 To byScale - 1
                 If bySourceByte <> 0 Then
                     For intInner = 0 To intWidth - 1
-                        abytTargetBars(intArrayPos) = scBlack
+                        ascTargetBars(intArrayPos) = scBlack
                         intArrayPos += 1
                     Next
                 Else
                     For intInner = 0 To intWidth - 1
-                        abytTargetBars(intArrayPos) = scWhite
+                        ascTargetBars(intArrayPos) = scWhite
                         intArrayPos += 1
                     Next
                 End If
@@ -201,7 +201,7 @@ Public Class BarcodeCODE128
         Dim bmTarget As SKBitmap = New SKBitmap(intWidth, intNewHeight, SKColorType.Rgb888x, SKAlphaType.Opaque)
         ' The array is pinned so the garbage collector cannot move it while Skia reads from its
         ' address.
-        Dim gchPixels As GCHandle = GCHandle.Alloc(abytTargetBars, GCHandleType.Pinned)
+        Dim gchPixels As GCHandle = GCHandle.Alloc(ascTargetBars, GCHandleType.Pinned)
         Try
             ' SKColor holds a 32-bit ARGB value, which lies in memory as B, G, R, A on
             ' little-endian Windows. That is why Bgra8888 is used to describe the array.
@@ -251,7 +251,7 @@ Public Class BarcodeCODE128
                 lstBarcodeData.Add(byColor)
             Next
             ' Not on a Byte flips every bit, so 255 and 0 swap exactly.
-            byColor = CByte(Not byColor) ' switch color for next element
+            byColor = Not byColor ' switch color for next element
         Next
         Return lstBarcodeData.ToArray
     End Function
@@ -273,8 +273,8 @@ Public Class BarcodeCODE128
         Dim intStartMode As Integer
         Dim intCurMode As Integer
 
-        ' Nothing here throws for Nothing. An empty string still yields start b, checksum 1 (104
-        ' mod 103) and stop.
+        ' Nothing here throws for an empty string: it still yields start b, checksum 1 (104 mod
+        ' 103) and stop.
         lstBarcodeChars.AddRange(strData.ToCharArray)
 
         'see if we must start with "b" or "c", make sure there are at least 2 chars in case we blow up the char array

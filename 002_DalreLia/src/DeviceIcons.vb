@@ -247,7 +247,7 @@ Public Class DeviceIcons
     End Sub
 
     Private Shared Function GetAdornerPoint(ByVal sBitmapSize As Size, _
-                                    ByVal bAdornerSize As Size, _
+                                    ByVal sAdornerSize As Size, _
                                     ByVal pPosition As Position) As Point
 
 
@@ -257,14 +257,14 @@ Public Class DeviceIcons
                 Return New Point(0, 0)
 
             Case Position.TopRight
-                Return New Point(sBitmapSize.Width - bAdornerSize.Width, 0)
+                Return New Point(sBitmapSize.Width - sAdornerSize.Width, 0)
 
             Case Position.BottomLeft
-                Return New Point(0, sBitmapSize.Height - bAdornerSize.Height)
+                Return New Point(0, sBitmapSize.Height - sAdornerSize.Height)
 
             Case Position.BottomRight
-                Return New Point(CInt(sBitmapSize.Width - bAdornerSize.Width), _
-                                 CInt(sBitmapSize.Height - bAdornerSize.Height))
+                Return New Point(sBitmapSize.Width - sAdornerSize.Width, _
+                                 sBitmapSize.Height - sAdornerSize.Height)
 
         End Select
 

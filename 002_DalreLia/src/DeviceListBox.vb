@@ -187,19 +187,19 @@ Public Class DeviceListBox
             Dim rectText As New Rectangle(e.Bounds.Left + 38, e.Bounds.Top + 2, e.Bounds.Width - 40, e.Bounds.Height - 4)
 
             Using brsBrush As New SolidBrush(e.ForeColor)
-                Using strFormat As New StringFormat(StringFormatFlags.NoWrap)
-                    strFormat.Alignment = StringAlignment.Near
-                    strFormat.LineAlignment = StringAlignment.Center
-                    strFormat.Trimming = StringTrimming.Character
+                Using sfFormat As New StringFormat(StringFormatFlags.NoWrap)
+                    sfFormat.Alignment = StringAlignment.Near
+                    sfFormat.LineAlignment = StringAlignment.Center
+                    sfFormat.Trimming = StringTrimming.Character
 
                     Using fntBold As New Font(e.Font, FontStyle.Bold)
-                        e.Graphics.DrawString(dDevice.MachineName, fntBold, brsBrush, New Rectangle(rectText.Left, rectText.Top, rectText.Width, CInt(rectText.Height / 2)), strFormat)
+                        e.Graphics.DrawString(dDevice.MachineName, fntBold, brsBrush, New Rectangle(rectText.Left, rectText.Top, rectText.Width, CInt(rectText.Height / 2)), sfFormat)
                     End Using
 
                     If dDevice.Version IsNot Nothing Then
-                        e.Graphics.DrawString(dDevice.SyncEndpoint.Address.ToString() & " (" & dDevice.Version.ToString() & ")", e.Font, brsBrush, New Rectangle(rectText.Left, CInt(rectText.Top + (rectText.Height / 2)), rectText.Width, CInt(rectText.Height / 2)), strFormat)
+                        e.Graphics.DrawString(dDevice.SyncEndpoint.Address.ToString() & " (" & dDevice.Version.ToString() & ")", e.Font, brsBrush, New Rectangle(rectText.Left, CInt(rectText.Top + (rectText.Height / 2)), rectText.Width, CInt(rectText.Height / 2)), sfFormat)
                     Else
-                        e.Graphics.DrawString(dDevice.SyncEndpoint.Address.ToString() & " (?)", e.Font, brsBrush, New Rectangle(rectText.Left, CInt(rectText.Top + (rectText.Height / 2)), rectText.Width, CInt(rectText.Height / 2)), strFormat)
+                        e.Graphics.DrawString(dDevice.SyncEndpoint.Address.ToString() & " (?)", e.Font, brsBrush, New Rectangle(rectText.Left, CInt(rectText.Top + (rectText.Height / 2)), rectText.Width, CInt(rectText.Height / 2)), sfFormat)
                     End If
                 End Using
             End Using

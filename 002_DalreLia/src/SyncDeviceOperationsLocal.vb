@@ -38,12 +38,12 @@ Public Class SyncDeviceOperationsLocal : Inherits SyncDeviceOperations
 
 		'Create a temporary file for the database
 		m_strTempFile = Path.GetTempFileName()
-		'Download the database from the computer
+		'Download the database from the device
 		abtData = m_scClient.DownloadDatabase()
 
 		'Save data to the temp file
-		Using FileStream As New FileStream(m_strTempFile, FileMode.Create, FileAccess.Write, FileShare.None)
-			FileStream.Write(abtData, 0, abtData.Length)
+		Using fsWriteFile As New FileStream(m_strTempFile, FileMode.Create, FileAccess.Write, FileShare.None)
+			fsWriteFile.Write(abtData, 0, abtData.Length)
 		End Using
 
 		'Open connection to the file
@@ -320,9 +320,7 @@ Public Class SyncDeviceOperationsLocal : Inherits SyncDeviceOperations
 			Return Guid.Parse(strGuid)
 		Else
 			For intLoop As Integer = 0 To strGuid.Length - 1 Step 2
-				Dim bNext As Byte
-				bNext = Byte.Parse(strGuid.Substring(intLoop, 2), Globalization.NumberStyles.HexNumber)
-				lstBytes.Add(bNext)
+				lstBytes.Add(Byte.Parse(strGuid.Substring(intLoop, 2), Globalization.NumberStyles.HexNumber))
 			Next
 			Return New Guid(lstBytes.ToArray)
 		End If

@@ -1,10 +1,10 @@
+''' <summary>
+''' Forwards each device operation to the SyncClient and reports progress through UpdateStatus.
+''' A status of 0 of 0 marks a step that has no measurable progress.
+''' </summary>
 Partial Public Class SyncDeviceOperationsRemote
     Inherits SyncDeviceOperations
 
-    ''' <summary>
-    ''' Forwards each device operation to the SyncClient and reports progress through UpdateStatus.
-    ''' A status of 0 of 0 marks a step that has no measurable progress.
-    ''' </summary>
     Private m_scClient As SyncClient
     Private m_dtDeviceType As DeviceType
 

@@ -8,7 +8,7 @@ Imports System.IO
 Public Class frmExport
     Inherits Form
 
-    Private WithEvents m_bwImport As New BackgroundWorker
+    Private WithEvents m_bwExport As New BackgroundWorker
 
     Private m_sStocktake As Database.StStocktake
 
@@ -71,9 +71,9 @@ Public Class frmExport
         End If
 
         'start export
-        m_bwImport.WorkerReportsProgress = True
-        m_bwImport.WorkerSupportsCancellation = True
-        m_bwImport.RunWorkerAsync(New ExportWorkerArguments(StocktakeID, strExportFile))
+        m_bwExport.WorkerReportsProgress = True
+        m_bwExport.WorkerSupportsCancellation = True
+        m_bwExport.RunWorkerAsync(New ExportWorkerArguments(StocktakeID, strExportFile))
 
     End Sub
 
@@ -81,7 +81,7 @@ Public Class frmExport
     ''' Every exit path sets e.Result, so the completion handler always receives an
     ''' ExportWorkerResult.
     ''' </summary>
-    Private Sub m_bwImport_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles m_bwImport.DoWork
+    Private Sub m_bwImport_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles m_bwExport.DoWork
         Dim args As ExportWorkerArguments
         Dim intRecordNum As Integer
 
@@ -131,7 +131,7 @@ Public Class frmExport
                     csv.WriteLine(r.StocktakeCode, r.StoreCode, r.Code, r.Count, r.FirstCount, r.LastCount)
 
                     'cancel if necessary
-                    If m_bwImport.CancellationPending() Then
+                    If m_bwExport.CancellationPending() Then
                         ' Rows already written stay in the file when the export is cancelled.
                         e.Result = New ExportWorkerResult(False, "Export operation cancelled.")
                         Exit Sub
@@ -140,7 +140,7 @@ Public Class frmExport
                     'report progress
                     If intRecordNum Mod 100 = 0 Then
                         ' The percentage argument is unused; progress travels in UserState.
-                        m_bwImport.ReportProgress(0, New ExportWorkerProgress(intRecordNum, itemCounts.Count))
+                        m_bwExport.ReportProgress(0, New ExportWorkerProgress(intRecordNum, itemCounts.Count))
                     End If
 
                     'increment counter
@@ -155,7 +155,7 @@ Public Class frmExport
             e.Result = New ExportWorkerResult(False, "Error exporting stocktake." & vbNewLine & vbNewLine & ex.GetType.Name & ": " & ex.Message)
         End Try
     End Sub
-    Private Sub m_bwImport_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles m_bwImport.ProgressChanged
+    Private Sub m_bwImport_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles m_bwExport.ProgressChanged
         Dim p As ExportWorkerProgress
 
         'show export progress
@@ -165,7 +165,7 @@ Public Class frmExport
         pbProgress.Value = p.CurrentRecord
     End Sub
 
-    Private Sub m_bwImport_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles m_bwImport.RunWorkerCompleted
+    Private Sub m_bwImport_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles m_bwExport.RunWorkerCompleted
         Dim r As ExportWorkerResult
 
         'get export result
@@ -175,12 +175,12 @@ Public Class frmExport
             'save export to database
             m_sStocktake.ExportTimestamp = DateTime.UtcNow
             m_sStocktake.Completed = True
-            Using SQL As New SqlClient.SqlConnection(Settings.ConnectionString)
-                SQL.Open()
+            Using scConnection As New SqlClient.SqlConnection(Settings.ConnectionString)
+                scConnection.Open()
 
-                Database.Database.Save(SQL)
+                Database.Database.Save(scConnection)
 
-                SQL.Close()
+                scConnection.Close()
             End Using
 
             MsgBox("Stocktake export successful.", MsgBoxStyle.Information, "Export Stocktake")

@@ -298,8 +298,8 @@ Public Class frmImport
     ''' <summary>Background worker thread that imports a stocktake.</summary>
     Private Sub m_bwImport_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles m_bwImport.DoWork
         Dim siImport = CType(e.Argument, StocktakeImport)
-        Dim exItems As Generic.List(Of String) = New Generic.List(Of String)()
-        Dim dctExCodes As Generic.Dictionary(Of String, Integer) = New Generic.Dictionary(Of String, Integer)()
+        Dim lstImportItemCodes As Generic.List(Of String) = New Generic.List(Of String)()
+        Dim dctItemIDsByCode As Generic.Dictionary(Of String, Integer) = New Generic.Dictionary(Of String, Integer)()
         Dim dctItems As Generic.Dictionary(Of String, StStockItem) = New Generic.Dictionary(Of String, StStockItem)()
 
         'Read the stock items and codes
@@ -374,9 +374,9 @@ Public Class frmImport
                                 Next
 
                                 'Delete items which are not represented in the import file.
-                                exItems.AddRange(From row As DataRow In dtStockItems.Rows Select CType(row("Item Code"), String))
+                                lstImportItemCodes.AddRange(From row As DataRow In dtStockItems.Rows Select CType(row("Item Code"), String))
                                 For Each stItem In rblStockItems.ToList()
-                                    If Not exItems.Contains(stItem.Code) Then rblStockItems.Remove(stItem)
+                                    If Not lstImportItemCodes.Contains(stItem.Code) Then rblStockItems.Remove(stItem)
                                 Next
 
                                 m_bwImport.ReportProgress(0, New ImportWorkerProgress(0, dtStockItems.Rows.Count))
@@ -432,7 +432,7 @@ Public Class frmImport
                                 For Each stItem In rblStockItems
                                     ' Each code is here once, since a code repeated in the stock
                                     ' CSV updates the item its first row made.
-                                    dctExCodes.Add(stItem.Code, stItem.ItemID)
+                                    dctItemIDsByCode.Add(stItem.Code, stItem.ItemID)
                                 Next
 
                                 'Remove all the existing stock codes, then import the file and rebuild them.
@@ -449,9 +449,9 @@ Public Class frmImport
 
                                     ' Codes whose Stock Code matches no item in this stocktake are
                                     ' dropped without notice.
-                                    If dctExCodes.ContainsKey(CType(rowCode("Stock Code"), String)) Then
+                                    If dctItemIDsByCode.ContainsKey(CType(rowCode("Stock Code"), String)) Then
                                         Dim stCode As StStockCode = New StStockCode
-                                        stCode.ItemID = dctExCodes(CType(rowCode("Stock Code"), String))
+                                        stCode.ItemID = dctItemIDsByCode(CType(rowCode("Stock Code"), String))
                                         stCode.Code = rowCode("GTIN")
                                         rblStockCodes.Add(stCode)
                                     End If

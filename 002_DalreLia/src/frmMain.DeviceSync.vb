@@ -3,14 +3,6 @@ Imports DalreLia.Sync
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    ' Whether the background worker is executing some task.
-
-    ' The current stocktake.
-
-    ' Mode that the application is in.
-
-    'Required by the Windows Form Designer
-
     ''' <summary>
     ''' Does nothing if the device is missing, absent or unavailable.
     ''' </summary>
@@ -141,26 +133,26 @@ Partial Public Class frmMain
     End Function
 
     Private Sub StocktakeSync_StatusUpdated(ByVal sender As Object, ByVal e As StatusUpdatedEventArgs)
-        Dim intProgress As Single
+        Dim sngProgress As Single
 
         ' A StageMax of zero reports no progress rather than dividing by zero. A ProgressMax of
         ' zero reports only the start of the current stage.
         If e.StageMax > 0 Then
-            intProgress = CType(e.Stage, Single) / CType(e.StageMax, Single)
+            sngProgress = CType(e.Stage, Single) / CType(e.StageMax, Single)
 
-            Dim intStageProgress As Single = CType(1, Single) / CType(e.StageMax, Single)
+            Dim sngStageProgress As Single = 1.0F / CType(e.StageMax, Single)
 
             If e.ProgressMax > 0 Then
-                intProgress += (CType(e.Progress, Single) / CType(e.ProgressMax, Single)) * intStageProgress
+                sngProgress += (CType(e.Progress, Single) / CType(e.ProgressMax, Single)) * sngStageProgress
             End If
         Else
-            intProgress = 0
+            sngProgress = 0
         End If
 
         ' Progress is scaled to a fixed maximum of 10000 so fractions survive the integer
         ' conversion. Stage 1 of 4 with progress 50 of 200 gives 0.25 + 0.25 × 0.25 = 0.3125, sent
         ' as 3125. Min caps the value at 10000 when Stage reaches StageMax.
-        BackgroundTasks.SetStatus(e.StatusText, CInt(Math.Min(intProgress * 10000, 10000)), 10000)
+        BackgroundTasks.SetStatus(e.StatusText, CInt(Math.Min(sngProgress * 10000, 10000)), 10000)
     End Sub
 
     Private Sub UpdateDeviceInfo()

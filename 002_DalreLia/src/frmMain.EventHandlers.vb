@@ -125,7 +125,7 @@ Partial Public Class frmMain
 
     ' Keyed by product code, so Add throws if two products share a code, and CreateDisplayData
     ' fails rather than showing both.
-    Dim hsDisplayProducts As New Dictionary(Of String, DisplayProduct)
+    Dim dctDisplayProducts As New Dictionary(Of String, DisplayProduct)
     Dim lsDisplayProducts As List(Of DisplayProduct)
     Dim strProductCode As String = Nothing
     Dim strDescription As String = Nothing
@@ -148,7 +148,7 @@ Partial Public Class frmMain
     If (strProductCode Is Nothing AndAlso strDescription Is Nothing) Then
 
       For Each smpProduct As SmProduct In Database.Database.SmProducts
-        hsDisplayProducts.Add(smpProduct.ProductCode, New DisplayProduct(smpProduct))
+        dctDisplayProducts.Add(smpProduct.ProductCode, New DisplayProduct(smpProduct))
       Next
 
     Else
@@ -156,7 +156,7 @@ Partial Public Class frmMain
       For Each smpProduct As SmProduct In Database.Database.SmProducts
         If (strProductCode Is Nothing OrElse smpProduct.ProductCode.Contains(strProductCode)) Then
           If (strDescription Is Nothing OrElse smpProduct.Description.ToUpper.Contains(strDescription)) Then
-            hsDisplayProducts.Add(smpProduct.ProductCode, New DisplayProduct(smpProduct))
+            dctDisplayProducts.Add(smpProduct.ProductCode, New DisplayProduct(smpProduct))
           End If
         End If
       Next
@@ -167,8 +167,8 @@ Partial Public Class frmMain
 
       For Each smbBarcode As SmBarcode In Database.Database.SmBarcodes
         ' Barcodes whose product was filtered out, or does not exist, are skipped.
-        If (hsDisplayProducts.ContainsKey(smbBarcode.ProductCode)) Then
-          hsDisplayProducts(smbBarcode.ProductCode).Barcodes.Add(smbBarcode.Barcode)
+        If (dctDisplayProducts.ContainsKey(smbBarcode.ProductCode)) Then
+          dctDisplayProducts(smbBarcode.ProductCode).Barcodes.Add(smbBarcode.Barcode)
         End If
       Next
 
@@ -176,15 +176,15 @@ Partial Public Class frmMain
 
       For Each smbBarcode As SmBarcode In Database.Database.SmBarcodes
         If (smbBarcode.Barcode.Contains(strBarcode)) Then
-          If (hsDisplayProducts.ContainsKey(smbBarcode.ProductCode)) Then
-            hsDisplayProducts(smbBarcode.ProductCode).Barcodes.Add(smbBarcode.Barcode)
+          If (dctDisplayProducts.ContainsKey(smbBarcode.ProductCode)) Then
+            dctDisplayProducts(smbBarcode.ProductCode).Barcodes.Add(smbBarcode.Barcode)
           End If
         End If
       Next
 
     End If
 
-    lsDisplayProducts = hsDisplayProducts.Values.ToList
+    lsDisplayProducts = dctDisplayProducts.Values.ToList
 
     If strBarcode IsNot Nothing Then
       ' With a barcode filter, products left with no matching barcode are dropped. Without one,

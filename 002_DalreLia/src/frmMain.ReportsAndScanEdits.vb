@@ -287,8 +287,6 @@ Partial Public Class frmMain
 
                     If (frmStockScan.ShowDialog(Me) = DialogResult.OK) Then
 
-                        Dim dteTimestamp As DateTime = DateTime.UtcNow
-
                         ' The dialog may return a different location from the one clicked, so the
                         ' location row is looked up again by item and location.
                         For Each loc As dsScanData.LocationRow In m_dsStocktakeData.Location.Rows

@@ -12,7 +12,7 @@ Public Class frmSettingsDatabase
     ''' </summary>
     Private m_blnDatastoresValid As Boolean = False
 
-    Private Sub frmSettings_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
+    Private Sub frmSettingsDatabase_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         ' This will load the settings into the screen
         LoadSettings()
     End Sub
