@@ -89,10 +89,10 @@ Public Class ProductJobTests
     End Function
 
     ''' <summary>
-    ''' Runs aTrigger on the UI thread; while the dialog T it opens is shown, fStep runs every 50 ms until it
+    ''' Runs aTrigger on the UI thread; while the dialog T it opens is shown, fnStep runs every 50 ms until it
     ''' returns True (the dialog is closed after 15 s so a failing step cannot hang the UI thread).
     ''' </summary>
-    Private Shared Sub WithDialog(Of T As Form)(aTrigger As Action, fStep As Func(Of T, Boolean))
+    Private Shared Sub WithDialog(Of T As Form)(aTrigger As Action, fnStep As Func(Of T, Boolean))
         Ui.Run(Sub()
                    Dim intTicks As Integer
                    Using tTimer As New Windows.Forms.Timer With {.Interval = 50}
@@ -100,7 +100,7 @@ Public Class ProductJobTests
                                                    Dim fDialog = Application.OpenForms.OfType(Of T).FirstOrDefault()
                                                    If fDialog Is Nothing OrElse Not fDialog.Visible Then Return
                                                    intTicks += 1
-                                                   If fStep(fDialog) Then
+                                                   If fnStep(fDialog) Then
                                                        tTimer.Stop()
                                                    ElseIf intTicks > 300 Then
                                                        tTimer.Stop()
@@ -139,7 +139,7 @@ Public Class ProductJobTests
         Dim strBarcodes = WriteCsv(Path.Combine(m_strIn, "gtin-S01-20240101.csv"), "M1,601")
         Dim strBadBarcodes = WriteCsv(Path.Combine(m_strDir, "bad.csv"), "M1,602", "M1")
         Dim ablnOk As New List(Of Boolean)
-        Dim aFill As Func(Of String, Func(Of frmManualImport, Boolean)) = Function(strBarcodeFile) Function(fDialog)
+        Dim fnFill As Func(Of String, Func(Of frmManualImport, Boolean)) = Function(strBarcodeFile) Function(fDialog)
                                                                                                           ablnOk.Add(fDialog.butOk.Enabled)
                                                                                                           fDialog.txtProductsFile.Text = strProducts
                                                                                                           ablnOk.Add(fDialog.butOk.Enabled)
@@ -149,7 +149,7 @@ Public Class ProductJobTests
                                                                                                           Return True
                                                                                                       End Function
         Ui.Run(Sub() ShowMain())
-        WithDialog(Sub() MainForm().mnuFileStockManagementManualImport.PerformClick(), aFill(strBarcodes))
+        WithDialog(Sub() MainForm().mnuFileStockManagementManualImport.PerformClick(), fnFill(strBarcodes))
         Drain()
         Assert.Equal({False, False, True}, ablnOk)
         Assert.Equal({"M1 Manual 3.00"}, DbProducts())
@@ -157,7 +157,7 @@ Public Class ProductJobTests
         Assert.Equal(2, Directory.GetFiles(m_strIn).Length)
         Assert.True(MainForm().mnuFileStockManagementProductErrors.Enabled)
 
-        WithDialog(Sub() MainForm().mnuFileStockManagementManualImport.PerformClick(), aFill(strBadBarcodes))
+        WithDialog(Sub() MainForm().mnuFileStockManagementManualImport.PerformClick(), fnFill(strBadBarcodes))
         Drain()
         Assert.False(BackgroundTasks.DataAvailable)
         Assert.True(TaskScheduler.Enabled)

@@ -20,8 +20,8 @@ Public Class StocktakeJobTests
     Private ReadOnly m_lstMessages As New List(Of String)
     Private Shared ReadOnly ms_objLock As New Object
     ' frmMain saves the settings whenever its splitter moves, as it does when it opens: the files are put back after each test.
-    Private Shared ReadOnly ms_strSettings As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Valtatia", "Stock Control System")
-    Private ReadOnly m_dicSettingsFiles As Dictionary(Of String, Byte()) = {"settings.xml", "settings_backup.xml"}.ToDictionary(Function(f) Path.Combine(ms_strSettings, f), Function(f) If(File.Exists(Path.Combine(ms_strSettings, f)), File.ReadAllBytes(Path.Combine(ms_strSettings, f)), Nothing))
+    Private Shared ReadOnly ms_strSettingsFolder As String = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Valtatia", "Stock Control System")
+    Private ReadOnly m_dicSettingsFiles As Dictionary(Of String, Byte()) = {"settings.xml", "settings_backup.xml"}.ToDictionary(Function(f) Path.Combine(ms_strSettingsFolder, f), Function(f) If(File.Exists(Path.Combine(ms_strSettingsFolder, f)), File.ReadAllBytes(Path.Combine(ms_strSettingsFolder, f)), Nothing))
     Private Shared ms_scUi As Threading.SynchronizationContext
 
     Public Sub New()

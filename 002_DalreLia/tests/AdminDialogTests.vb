@@ -1,5 +1,5 @@
 <Collection("WinForms")>
-Public Class AdminAndStocktakeTests
+Public Class AdminDialogTests
 
     <Fact>
     Public Sub AdminDialogRefusesWrongPasswordAcceptsRightOneAndNeedsNoneWithoutHash()
