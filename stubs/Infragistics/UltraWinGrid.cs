@@ -17,7 +17,7 @@ namespace Infragistics.Win.UltraWinGrid
 {
     public class UltraGrid : UserControl, ISupportInitialize
     {
-        sealed class View { public UltraGridBand Band; public DataGridView G; public View Parent; public UltraGridRow ParentRow; public object Last; }
+        sealed class View { public UltraGridBand Band; public DataGridView Grid; public View Parent; public UltraGridRow ParentRow; public object Last; }
         sealed class Box { public object Value { get; set; } }
         readonly List<View> views = new List<View>();
         object src;
@@ -29,7 +29,8 @@ namespace Infragistics.Win.UltraWinGrid
         void ISupportInitialize.BeginInit() { }
         void ISupportInitialize.EndInit() { }
 
-        // hideNewColumns: only the layout's columns are shown when the band has any.
+        // hideNewColumns is taken as true, as every caller passes it: only the layout's columns are shown
+        // when the band has any.
         public void SetDataBinding(object dataSource, string dataMember, bool hideNewColumns)
         {
             src = dataSource;
@@ -41,15 +42,15 @@ namespace Infragistics.Win.UltraWinGrid
 
         void Build()
         {
-            var L = DisplayLayout;
-            if (L.Bands.Count == 0) L.Bands.Add(new UltraGridBand("Band 0", -1));
-            var tlp = new TableLayoutPanel { Dock = DockStyle.Fill, ColumnCount = 1, RowCount = L.Bands.Count };
-            foreach (var b in L.Bands)
+            var layout = DisplayLayout;
+            if (layout.Bands.Count == 0) layout.Bands.Add(new UltraGridBand("Band 0", -1));
+            var tlp = new TableLayoutPanel { Dock = DockStyle.Fill, ColumnCount = 1, RowCount = layout.Bands.Count };
+            foreach (var b in layout.Bands)
             {
                 var g = new DataGridView { Dock = DockStyle.Fill, AutoGenerateColumns = false, AllowUserToAddRows = false, AllowUserToDeleteRows = false,
                     RowHeadersVisible = false, SelectionMode = DataGridViewSelectionMode.FullRowSelect, MultiSelect = false, BackgroundColor = SystemColors.Window,
-                    AutoSizeColumnsMode = L.AutoFitStyle == AutoFitStyle.ResizeAllColumns ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None };
-                var v = new View { Band = b, G = g, Parent = b.ParentIndex >= 0 ? views[b.ParentIndex] : null };
+                    AutoSizeColumnsMode = layout.AutoFitStyle == AutoFitStyle.ResizeAllColumns ? DataGridViewAutoSizeColumnsMode.Fill : DataGridViewAutoSizeColumnsMode.None };
+                var v = new View { Band = b, Grid = g, Parent = b.ParentIndex >= 0 ? views[b.ParentIndex] : null };
                 object old = null;
                 g.CurrentCellChanged += (s, e) => Follow(v, false);
                 g.CellBeginEdit += (s, e) => { e.Cancel = !Editable(b, Col(g, e.ColumnIndex)); old = Cell(v, e.RowIndex, e.ColumnIndex).Value; };
@@ -58,7 +59,7 @@ namespace Infragistics.Win.UltraWinGrid
                 g.CellFormatting += (s, e) =>
                 {
                     var c = Col(g, e.ColumnIndex);
-                    var text = (e.Value == null || e.Value is DBNull) ? c.NullText : L.ValueLists.FirstOrDefault(x => x.Id == c.ValueListId)?.ValueListItems.FirstOrDefault(x => Equals(x.DataValue, e.Value))?.DisplayText;
+                    var text = (e.Value == null || e.Value is DBNull) ? c.NullText : layout.ValueLists.FirstOrDefault(x => x.Id == c.ValueListId)?.ValueListItems.FirstOrDefault(x => Equals(x.DataValue, e.Value))?.DisplayText;
                     if (text != null) { e.Value = text; e.FormattingApplied = true; }
                 };
                 g.DataError += (s, e) => { };
@@ -78,17 +79,17 @@ namespace Infragistics.Win.UltraWinGrid
         }
 
         static UltraGridColumn Col(DataGridView g, int i) => (UltraGridColumn)g.Columns[i].Tag;
-        UltraGridCell Cell(View v, int r, int c) => new UltraGridCell(Row(v, r), Col(v.G, c));
+        UltraGridCell Cell(View v, int r, int c) => new UltraGridCell(Row(v, r), Col(v.Grid, c));
         UltraGridRow Row(View v, int r)
         {
-            var o = v.G.Rows[r].DataBoundItem;
+            var o = v.Grid.Rows[r].DataBoundItem;
             return new UltraGridRow(DisplayLayout, v.Band, o is Box x ? x.Value : o, v.ParentRow);
         }
 
         // Rebinds the child bands of v to the current row of v.
         void Follow(View v, bool force)
         {
-            var r = v.G.CurrentRow;
+            var r = v.Grid.CurrentRow;
             var row = r == null || r.Index < 0 ? null : Row(v, r.Index);
             if (!force && row?.ListObject == v.Last) return;
             v.Last = row?.ListObject;
@@ -104,7 +105,7 @@ namespace Infragistics.Win.UltraWinGrid
         {
             var t = list == null ? null : ListBindingHelper.GetListItemType(list);
             if (t == typeof(string) || t != null && t.IsPrimitive) list = list.Cast<object>().Select(o => new Box { Value = o }).ToList();
-            var g = v.G;
+            var g = v.Grid;
             if (list != null && g.Columns.Count == 0)
             {
                 var props = ListBindingHelper.GetListItemProperties(list);

@@ -83,7 +83,7 @@ class Session(TcpClient tcp)
     static readonly Encoding Ansi = Encoding.GetEncoding(1252);
     static long tranSeq;
     readonly NetworkStream ns = tcp.GetStream();
-    readonly W w = new();
+    readonly TokenWriter w = new();
     readonly Dictionary<string, Dictionary<string, string>> declared = new(StringComparer.OrdinalIgnoreCase);
     SqliteConnection db;
     string dbName = "master", loginDb;
@@ -105,8 +105,8 @@ class Session(TcpClient tcp)
                         case 0x12: w.Bytes([0, 0, 21, 0, 6, 1, 0, 27, 0, 1, 2, 0, 28, 0, 1, 4, 0, 29, 0, 1, 0xFF, 16, 0, 0x07, 0xD0, 0, 0, 2, 0, 0]); break; // VERSION, ENCRYPTION=NOT_SUP, INSTOPT, MARS off
                         case 0x10: if (!Login(p)) { Send(); return; } break;
                         case 0x01: int at = BitConverter.ToInt32(p, 0); Run(Encoding.Unicode.GetString(p, at, p.Length - at), [], false); break;
-                        case 0x03: Rpc(new R(p)); break;
-                        case 0x0E: Transaction(new R(p)); break;
+                        case 0x03: Rpc(new RequestReader(p)); break;
+                        case 0x0E: Transaction(new RequestReader(p)); break;
                         case 0x06: Done(DONE, 0x20, 0, 0); break; // attention: the request already ran to its end
                         default: return;
                     }
@@ -214,7 +214,7 @@ class Session(TcpClient tcp)
         w.Byte(0xE3); w.U16(3 + 2 * (value.Length + old.Length)); w.Byte(type); w.BVarChar(value); w.BVarChar(old);
     }
 
-    void Transaction(R r)
+    void Transaction(RequestReader r)
     {
         try
         {
@@ -247,7 +247,7 @@ class Session(TcpClient tcp)
             if (v != 0) { w.Byte(8); w.U64(v); } else w.Byte(0);
     }
 
-    void Rpc(R r)
+    void Rpc(RequestReader r)
     {
         int len = r.U16();
         var proc = len == 0xFFFF ? (r.U16() == 10 ? "sp_executesql" : "") : r.Str(len);
@@ -452,7 +452,7 @@ class Session(TcpClient tcp)
         _ => decimal.Parse(Convert.ToString(v, CultureInfo.InvariantCulture), NumberStyles.Float, CultureInfo.InvariantCulture),
     };
 
-    // Statements of a batch, split at semicolons outside quotes, brackets and comments.
+    // Statements of a batch, split at semicolons outside quotes, brackets and -- comments.
     static IEnumerable<string> Split(string sql)
     {
         var sb = new StringBuilder();
@@ -507,7 +507,7 @@ class Session(TcpClient tcp)
 }
 
 // Reader of a request: positioned after ALL_HEADERS for batches, RPC and transaction requests.
-class R(byte[] b)
+class RequestReader(byte[] b)
 {
     static readonly Encoding Ansi = Encoding.GetEncoding(1252);
     int i = BitConverter.ToInt32(b, 0);
@@ -571,7 +571,7 @@ class R(byte[] b)
     }
 }
 
-class W
+class TokenWriter
 {
     readonly MemoryStream m = new();
     public int Pos => (int)m.Length;
