@@ -79,7 +79,7 @@ public class LabelTests
     static string[] Lines(string strText, float sngWidth)
     {
         using var f = new Font(20);
-        var lines = (IList)typeof(Label).Assembly.GetType("Valtatia.RetailMobility.LabelLayout.TextDraw")
+        var lines = (IList)typeof(TextDraw)
             .GetMethod("SplitLines", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, new object[] { strText, f, sngWidth });
         return lines.Cast<object>().Select(o => (string)o.GetType().GetProperty("Text").GetValue(o)).ToArray();
     }
