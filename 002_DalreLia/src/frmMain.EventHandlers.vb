@@ -49,7 +49,9 @@ Partial Public Class frmMain
   End Sub
 
   Private Sub scOuterContainer_SplitterMoved(sender As Object, e As SplitterEventArgs) Handles scOuterContainer.SplitterMoved
-    ' The splitter position is saved on every move, not only on close.
+    ' The splitter position is saved on every move, not only on close; the designer's position,
+    ' set before the form has a handle, is not a move and would overwrite the saved one.
+    If Not IsHandleCreated Then Return
     Settings.SplitterDistance = e.SplitX
     Settings.SaveSettings()
   End Sub

@@ -23,8 +23,8 @@ Public Class ReportTests
     ' Items (ID, code, price, freeze): A counted 3 in bay 10 and 4 in bay 2; B 5 in B1; C never
     ' counted; D 1 in bay 2; E scanned 3 and adjusted -3 in bay 2; F frozen at 0, never counted.
     Public Sub New()
-        ' frmMain's splitter handler saves Settings while the form is built; keep that file out of
-        ' the machine's settings folder.
+        ' Settings of the test's own, in a folder of its own: no report run touches the machine's
+        ' settings file.
         Swap(GetType(clsSettings), "ms_strSettingsPath", m_strSettingsPath)
         Swap(GetType(modMain), "Settings", New clsSettings)
         Dim gID = m_sStocktake.StocktakeID

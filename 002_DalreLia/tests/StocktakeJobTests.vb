@@ -510,6 +510,20 @@ Public Class StocktakeJobTests
         Assert.Equal(ablnModes(0), ablnModes(2))
     End Sub
 
+    <Fact>
+    Public Sub SplitterOpensWhereItWasLeftAndEveryMoveIsSaved()
+        modMain.Settings.SplitterDistance = 356
+        Dim lstOpened As New List(Of Integer)
+        RunMain(Sub(frm)
+                    lstOpened.Add(frm.scOuterContainer.SplitterDistance)
+                    frm.scOuterContainer.SplitterDistance = 300
+                End Sub, False)
+        modMain.Settings = clsSettings.LoadSettings()
+        RunMain(Sub(frm) lstOpened.Add(frm.scOuterContainer.SplitterDistance), False)
+        Assert.Equal({356, 300}, lstOpened)
+        Assert.Equal(300, clsSettings.LoadSettings().SplitterDistance)
+    End Sub
+
 #End Region
 
 #Region "Rules"
